@@ -55,4 +55,11 @@ Public Class languageList
 
     End Sub
 
+    Private Sub Button1_Click(sender As Object, e As System.EventArgs)
+        If ListBox1.SelectedItem Is Nothing Then Return
+        Selection = New KeyValuePair(Of String, String)(ListBox1.SelectedItem, codes(ListBox1.SelectedItem))
+        DialogResult = DialogResult.OK
+        Close()
+    End Sub
+
 End Class

@@ -1,7 +1,6 @@
 Imports System
 Imports System.IO
 Imports System.IO.DirectoryInfo
-Imports System.IO.FileInfo
 Imports System.Collections
 Imports System.Collections.Generic
 Imports System.Collections.Specialized
