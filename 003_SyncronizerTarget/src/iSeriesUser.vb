@@ -110,7 +110,7 @@ Public Class iSeriesUser
     End Function
 
     Public Function Create(ByVal password As String) As Boolean
-        Dim cmd As String = "CRTUSRPRF USRPRF(" & Me.Id.Trim & ") PASSWORD(" & password.Trim & ") STATUS(*DISABLED) LMTCPB(*YES) TEXT(''Created via Active Directory'')"
+        Dim cmd As String = "CRTUSRPRF USRPRF(" & Me.Id.Trim & ") PASSWORD(" & password.Trim & ") STATUS(*DISABLED) LMTCPB(*YES) TEXT('Created via Active Directory')"
 
         If Me.Id.Trim = String.Empty Or password = String.Empty Then
             Throw New System.ArgumentException("User or Password not specified or properly initialized.")
@@ -150,7 +150,7 @@ Public Class iSeriesUser
         Else
             attentionProgramStr = attentionProgramLibrary & "/" & attentionProgram
         End If
-        cmd = String.Format("CRTUSRPRF USRPRF({0}) PASSWORD({1}) INLPGM({2}) JOBD({3}/{4}) OWNER({5}) GRPPRF({6}) ACGCDE({7}) OUTQ({8}) TEXT(''{9}'') INLMNU({10}/{11}) STATUS(*ENABLED) LMTCPB({12}) ATNPGM({13}) SPCAUT({14}) ", _
+        cmd = String.Format("CRTUSRPRF USRPRF({0}) PASSWORD({1}) INLPGM({2}) JOBD({3}/{4}) OWNER({5}) GRPPRF({6}) ACGCDE({7}) OUTQ({8}) TEXT('{9}') INLMNU({10}/{11}) STATUS(*ENABLED) LMTCPB({12}) ATNPGM({13}) SPCAUT({14}) ", _
                        Me.Id.Trim, _
                        password.Trim, _
                        initialProgramStr, _
@@ -213,7 +213,7 @@ Public Class iSeriesUser
             enabledStr = "*DISABLED"
         End If
 
-        cmd = String.Format("CHGUSRPRF USRPRF({0}) PASSWORD({1}) INLPGM({2}) JOBD({3}/{4}) OWNER({5}) GRPPRF({6}) ACGCDE({7}) OUTQ({8}) TEXT(''{9}'') INLMNU({10}/{11}) STATUS({15}) LMTCPB({12}) ATNPGM({13}) SPCAUT({14}) ", _
+        cmd = String.Format("CHGUSRPRF USRPRF({0}) PASSWORD({1}) INLPGM({2}) JOBD({3}/{4}) OWNER({5}) GRPPRF({6}) ACGCDE({7}) OUTQ({8}) TEXT('{9}') INLMNU({10}/{11}) STATUS({15}) LMTCPB({12}) ATNPGM({13}) SPCAUT({14}) ", _
                         Me.Id.Trim, _
                         password.Trim, _
                         initialProgramStr, _

@@ -487,6 +487,7 @@ Public Class iSeriesConnection
         Me.ISeriesPassword = oiseriesconnection.ISeriesPassword
         Me.ISeriesLibrary = oiseriesconnection.ISeriesLibrary
         Me.ISeriesConnectionType = oiseriesconnection.ISeriesConnectionType
+        Return True
     End Function
     ''' <summary>
     ''' Loads the connection settings from the configuration.
