@@ -165,15 +165,15 @@ Partial Public Class FSFileSystem
         End If
         ' The path is split on "\", and the drive segment such as "C:" seeds the builder rather
         ' than being created.
-        pathSplitString = workString.Split("\")
+        pathSplitString = workString.Replace(Path.DirectorySeparatorChar, "\"c).Split("\")
 
         ' Ok, at this point, we have an absolute path specified.
         Dim workDirectoryName As String = "" ' Used as a simple name
-        Dim workDirectoryBuilder As String = "" ' Used to build the name of the working directory (drill-down)
+        Dim workDirectoryBuilder As String = Nothing ' Used to build the name of the working directory (drill-down)
         ' Start the process of building the folder name
         For Each PathDir In pathSplitString
             workDirectoryName = PathDir
-            If Not IsNothing(workDirectoryName) AndAlso workDirectoryName.Trim > String.Empty AndAlso workDirectoryName.Length > 1 AndAlso Not workDirectoryName.Substring(1, 1) = ":" AndAlso workDirectoryBuilder <> String.Empty Then
+            If Not IsNothing(workDirectoryName) AndAlso workDirectoryName.Trim > String.Empty AndAlso Not workDirectoryName.EndsWith(":") AndAlso workDirectoryBuilder IsNot Nothing Then
                 ' The test folder does not currently exist.  attempt to create it.
                 If Not Directory.Exists(workDirectoryBuilder & "\" & workDirectoryName) Then
                     If BuildIfMissing Then
@@ -232,7 +232,7 @@ Partial Public Class FSFileSystem
             ' path throws.
             If VolumePath.Substring(1, 1) = ":" Then
                 drv = New DriveInfo(VolumePath.Substring(0, 1))
-            ElseIf VolumePath.Substring(1, 2) = "\\" Then
+            ElseIf Path.IsPathRooted(VolumePath) Then
                 drv = New DriveInfo(VolumePath)
             End If
         Else

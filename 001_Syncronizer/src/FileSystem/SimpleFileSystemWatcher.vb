@@ -6,7 +6,7 @@ Imports System.Threading.ManualResetEvent
 Namespace FileSystem
 
     Public Class SimpleFileSystemWatcher
-        Private r As Syncronizer.ServicesFramework.ServiceReporter
+        Private r As New Syncronizer.ServicesFramework.ServiceReporter
         Dim _FileSystemWatcher As FileSystemWatcher
         ''' <summary>
         ''' A manual-reset event stays signalled until the waiting side resets it, so several

@@ -1,7 +1,7 @@
 Namespace Windows
 Public Class EventLogUtilities
 
-    Dim r As Syncronizer.ServicesFramework.ServiceReporter
+    Dim r As New Syncronizer.ServicesFramework.ServiceReporter
 
     Private _AppName As String = "Unknown"
     Private _Machine As String = "."

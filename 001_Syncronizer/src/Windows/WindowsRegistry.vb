@@ -95,7 +95,7 @@ Public Class WindowsRegistry
     ''' <param name="RegistryKeyPath">The Registry key path formatted like Software\Company\Maintenance Tasks\Heartbeat.</param>
     ''' <param name="RegistryKey">The Registry key name to value. This is the Name value in the pair, like ProcessFromTime</param>
     Public Function GetRegistryKeyMultiSZ(ByVal registryHave As RegistryHive, ByVal RegistryKeyPath As String, ByVal RegistryKey As String) As String()
-        Return GetRegistryValue(RegistryHive, RegistryKeyPath, RegistryKey)
+        Return GetRegistryValue(registryHave, RegistryKeyPath, RegistryKey)
     End Function
 
     ''' <summary>
@@ -285,7 +285,7 @@ Public Class WindowsRegistry
             ' unless swGenerateExceptionOnSetError rethrows.
             If reg Is Nothing Then
                 Try
-                    regSub.CreateSubKey(field)
+                    reg = regSub.CreateSubKey(field)
                 Catch ex As Exception
                     _LastException = ex
                     Try
@@ -298,7 +298,8 @@ Public Class WindowsRegistry
                     If swGenerateExceptionOnSetError Then Throw ex
                     Return Nothing
                 End Try
-            Else
+            End If
+            If reg IsNot Nothing Then
                 ' The previous handle is closed before it is replaced, so at most one opened
                 ' subkey is held while walking.
                 If Not regSub Is Nothing Then
@@ -347,7 +348,7 @@ Public Class WindowsRegistry
     ''' <param name="RegistryValue">The value to store in the registry</param>
     ''' <returns>Boolean result. True if successful, False if it fails.</returns>
     Public Function SetRegistryKeyMultiSZ(ByVal registryHave As RegistryHive, ByVal RegistryKeyPath As String, ByVal RegistryKey As String, ByVal registryvalue As Object) As Boolean
-        Return SetRegistryValue(RegistryHive, RegistryKeyPath, RegistryKey, registryvalue, RegistryValueKind.Unknown)
+        Return SetRegistryValue(registryHave, RegistryKeyPath, RegistryKey, registryvalue, RegistryValueKind.Unknown)
     End Function
 
     ''' <summary>
@@ -501,7 +502,9 @@ Public Class WindowsRegistry
             Catch ex1 As Exception
             End Try
             If swGenerateExceptionOnSetError Then Throw ex
+            Return False
         End Try
+        Return True
     End Function
 
     ''' <summary>
@@ -538,7 +541,9 @@ Public Class WindowsRegistry
             Catch ex1 As Exception
             End Try
             If swGenerateExceptionOnSetError Then Throw ex
+            Return False
         End Try
+        Return True
     End Function
 
     ''' <summary>
