@@ -262,7 +262,7 @@ Public Class SQLConnection
             ck.SetValue("SQLDBServer", _SQLDBServer, RegistryValueKind.String)
             ck.SetValue("SQLDBUserID", _SQLDBUserID, RegistryValueKind.String)
             ck.SetValue("SQLDBPassword", _SQLDBPassword, RegistryValueKind.String)
-            ck.SetValue("SQLDBConnectionRetry", _SQLConnectionRetry, RegistryValueKind.String)
+            ck.SetValue("SQLDBConnectionRetry", _SQLConnectionRetry.ToString, RegistryValueKind.String)
             If _SQLDBUseDefaultCredentials Then
                 ck.SetValue("SQLDBUseDefaultCredentials", "1", RegistryValueKind.String)
             Else
@@ -294,6 +294,7 @@ Public Class SQLConnection
         SQLDBPassword = DBPassword
         SQLDbUseDefaultCredentials = DBUseNTAuthentication
         SQLDBUserID = DBUserID
+        Return True
     End Function
 
     ''' <summary>
@@ -585,6 +586,7 @@ Public Class SQLConnection
         If Not _oCN Is Nothing Then
             If _oCN.State = ConnectionState.Open Then _oCN.Close() : _oCN = Nothing
         End If
+        Return _oCN Is Nothing
     End Function
 
 
