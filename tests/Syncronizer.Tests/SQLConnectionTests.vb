@@ -11,7 +11,7 @@ Public Class SQLConnectionTests
     ' The first login of the stand-in's logins file: {name, password}.
     Private Shared Function Login() As String()
         Dim line As String = IO.File.ReadAllLines(Environment.GetEnvironmentVariable("SYNC_SQLSERVER_LOGINS")).First(Function(l) l.Trim() <> "" AndAlso Not l.TrimStart().StartsWith("#"))
-        Return line.Trim().Split(New Char() {" "c, vbTab}, 2, StringSplitOptions.RemoveEmptyEntries)
+        Return line.Trim().Split(New Char() {" "c, vbTab}, 2).Select(Function(x) x.Trim()).ToArray()
     End Function
 
     <Fact>
