@@ -67,17 +67,17 @@ Public MustInherit Partial Class WindowsServiceBase
     End Property
 
     ''' <summary>
-    ''' Only the getter signals the event; setting the value alone wakes nothing.
+    ''' Setting the value signals Interrupt, so a MainThreadProc waiting on it wakes and sees it.
     ''' </summary>
     Public Property ShutdownRequested() As Boolean
         Get
-            'MainThreadProc looks for ShutdownRequested to return true/false
-            'so we use this to set the event and let processing continue
-            _interruptEvent.Set()
             Return _ShutdownRequested
         End Get
         Set(ByVal value As Boolean)
             _ShutdownRequested = value
+            'MainThreadProc looks for ShutdownRequested to return true/false
+            'so we use this to set the event and let processing continue
+            _interruptEvent.Set()
         End Set
     End Property
 
@@ -137,6 +137,7 @@ Public MustInherit Partial Class WindowsServiceBase
     Public Sub Restart()
         R.TraceEnter()
         Shutdown()
+        _ShutdownRequested = False
         Initialize()
         Start()
         R.TraceLeave()
@@ -191,7 +192,7 @@ Public MustInherit Partial Class WindowsServiceBase
         Do Until _running
             Initialize()
             ' Once ShutdownRequested is True, Start reinitialises and returns without starting a
-            ' thread, and nothing here clears the flag.
+            ' thread; Restart clears the flag before it starts again.
             If _ShutdownRequested Then
                 Exit Sub
             End If
@@ -249,6 +250,7 @@ Public MustInherit Partial Class WindowsServiceBase
 
     Private Sub StartConsole()
         _Console = New WindowsServiceConsole(ApplicationName)
+        AddHandler _Console.NotifyShutdownRequested, AddressOf ConsoleExit
         ' Blocks this console thread until the form closes.
         Application.Run(_Console)
     End Sub
