@@ -517,7 +517,7 @@ Public Class ActiveDirectoryUtilities
         Dim dTarget As DirectoryEntry
 
         Dim dTargetName As String = "CN=" & sUserName
-        Dim dCurrent As New DirectoryEntry(GetDirectoryEntry())
+        Dim dCurrent As DirectoryEntry = GetDirectoryEntry()
         dChildren = dCurrent.Children
         ' The object must exist on the server before SetPassword can be invoked, so SAMAccountName
         ' is committed first and the password is set before the account is enabled.
@@ -544,7 +544,7 @@ Public Class ActiveDirectoryUtilities
     ''' </summary>
     Private Shared Sub EnableAccount(ByVal de As DirectoryEntry)
         Dim exp As Integer = de.Properties("userAccountControl").Value
-        de.Properties("userAccountControl").Value = exp Or &H1
+        de.Properties("userAccountControl").Value = exp Or ADAccountOptions.UF_NORMAL_ACCOUNT
         de.CommitChanges()
 
         '// UF_ACCOUNTDISABLE 0x0002
@@ -624,7 +624,7 @@ Public Class ActiveDirectoryUtilities
             Dim deUser As DirectoryEntry = New DirectoryEntry(results.Path)
             SetProperty(deUser, "department", userDepartment)
             SetProperty(deUser, "title", userTitle)
-            SetProperty(deUser, "phone", userPhoneExt)
+            SetProperty(deUser, "telephoneNumber", userPhoneExt)
             deUser.CommitChanges()
             deUser.Close()
         End If
@@ -789,9 +789,9 @@ Public Class ActiveDirectoryUtilities
     Public Sub RemoveUserFromGroup(ByVal UserName As String, ByVal GroupName As String)
         ' Group and user are taken only from directly under CN=Users; no search is made.
         Dim sPattern As String = "/CN=" & GroupName & ",CN=Users," & GetLDAPDomain
-        Dim de As DirectoryEntry = GetDirectoryObject(sPattern)
+        Dim de As DirectoryEntry = GetDirectoryObject(sPattern, ADAdminUser, ADAdminPassword)
         sPattern = "/CN=" & UserName & ",CN=Users," & GetLDAPDomain
-        Dim tde As DirectoryEntry = GetDirectoryObject(sPattern)
+        Dim tde As DirectoryEntry = GetDirectoryObject(sPattern, ADAdminUser, ADAdminPassword)
         de.Invoke("Remove", tde.Path.ToString)
         de.Close()
         tde.Close()
@@ -1438,9 +1438,9 @@ Public Class ActiveDirectoryUtilities
         Return Environment.UserDomainName
     End Function
 
-    Public Function ADDateToDate(ByVal InputDate As Integer) As String
+    Public Function ADDateToDate(ByVal InputDate As Long) As String
         Dim _timeSince1601 As Long
-        _timeSince1601 = _timeSince1601 / 600000000
+        _timeSince1601 = InputDate / 600000000
         _timeSince1601 = _timeSince1601 / 1440
         Return CDate("#1/1/1601#").AddDays(_timeSince1601)
     End Function

@@ -86,7 +86,7 @@ Public Class WindowsShellex
         ' Commas are removed from each field before joining, because readers split on commas and
         ' take exactly four parts. Server and user are trimmed; password and database name are
         ' not. For example, " srv01 ", "sa", "p,w", "db" becomes "srv01,sa,pw,db".
-        SetActiveDirectorySQLConnectionData(SQLServer.Trim.Replace(",", "") & "," & SQLUserid.Trim.Replace(",", "") & "," & sqlUserPassword.Replace(",", "") & "," & sqlDBName.Replace(",", ""), LogWriter)
+        Return SetActiveDirectorySQLConnectionData(SQLServer.Trim.Replace(",", "") & "," & SQLUserid.Trim.Replace(",", "") & "," & sqlUserPassword.Replace(",", "") & "," & sqlDBName.Replace(",", ""), LogWriter)
     End Function
 
     ''' <summary>
@@ -209,7 +209,7 @@ Public Class WindowsShellex
     Public Overloads Function SetActiveDirectorySQLConnectionData(ByVal SQLServer As String, ByVal SQLUserid As String, ByVal sqlUserPassword As String, ByVal sqlDBName As String) As Boolean
         ' Builds the same four-field, comma-separated string as the logging overload. Commas
         ' inside any field are dropped so the reader's split still yields four parts.
-        SetActiveDirectorySQLConnectionData(SQLServer.Trim.Replace(",", "") & "," & SQLUserid.Trim.Replace(",", "") & "," & sqlUserPassword.Replace(",", "") & "," & sqlDBName.Replace(",", ""))
+        Return SetActiveDirectorySQLConnectionData(SQLServer.Trim.Replace(",", "") & "," & SQLUserid.Trim.Replace(",", "") & "," & sqlUserPassword.Replace(",", "") & "," & sqlDBName.Replace(",", ""))
     End Function
 
     ''' <summary>
@@ -879,9 +879,9 @@ Public Class WindowsShellex
             Dim wWWHomePage As String
             wWWHomePage = utils.GetProperty(ADConfigDirectoryEntry, "wWWHomePage")
             If wWWHomePage Is Nothing OrElse wWWHomePage.Trim = String.Empty Then
-                isSharexInstalled = True
-            Else
                 isSharexInstalled = False
+            Else
+                isSharexInstalled = True
             End If
         Catch ex As Exception
             _LastException = ex
