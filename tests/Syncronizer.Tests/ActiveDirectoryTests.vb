@@ -1,6 +1,5 @@
 Imports System.DirectoryServices
 Imports System.IO
-Imports System.Reflection
 Imports System.Runtime.InteropServices
 Imports Syncronizer.Windows
 
