@@ -30,6 +30,7 @@ Public Class User
     Public Enum ImageDeliveryTypes
         PDF = 1
         Spooler = 2
+        EPN = 3
     End Enum
     Private _ImageDelivery As ImageDeliveryTypes
     Public Property ImageDelivery() As ImageDeliveryTypes
