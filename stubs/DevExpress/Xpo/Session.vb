@@ -120,7 +120,12 @@ Namespace DevExpress.Xpo
             Dim layer As IDataLayer
             If _connection IsNot Nothing Then
                 If _connection.State <> ConnectionState.Open Then _connection.Open()
-                layer = New SimpleDataLayer(New FileDataStore(_connection.Database, AutoCreateOption.DatabaseAndSchema))
+                Dim database As Object = _connection.Database
+                If String.IsNullOrEmpty(CStr(database)) Then
+                    Dim b As New DbConnectionStringBuilder() With {.ConnectionString = _connection.ConnectionString}
+                    If Not b.TryGetValue("initial catalog", database) Then b.TryGetValue("database", database)
+                End If
+                layer = New SimpleDataLayer(New FileDataStore(CStr(database), AutoCreateOption.DatabaseAndSchema))
             Else
                 layer = XpoDefault.DataLayer
                 If layer Is Nothing Then Throw New InvalidOperationException("No data layer: set XpoDefault.DataLayer or the session's Connection.")
