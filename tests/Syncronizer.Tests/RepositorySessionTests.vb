@@ -13,6 +13,7 @@ Public Class RepositorySessionTests
         Dim db As String = RepositoryTests.NewDatabase()
         Dim values As New Hashtable
         Assert.True(New Syncronizer.Data.SQLConnection("127.0.0.1", db, False, "sa", "pw", 2).SaveConfiguration(values))
+        ' The folder is made first: WindowsRegistry.BuildRegistryPath builds only one missing level (gaps-001 F8).
         Registry.LocalMachine.CreateSubKey(Folder).Close()
         Assert.True(New Syncronizer.Windows.WindowsRegistry().SetRegistryFolderValues(RegistryHive.LocalMachine, Folder, values, True))
         ' Mono writes registry changes to disk a few seconds later; another process reads them now.
@@ -20,10 +21,6 @@ Public Class RepositorySessionTests
             key.Flush()
         End Using
         Return db
-    End Function
-
-    Private Shared Function Named(ByVal db As String) As RepositorySession
-        Return New RepositorySession("127.0.0.1", "sa", "pw", db)
     End Function
 
     Private Shared Function Users(ByVal s As Session) As String()
@@ -45,10 +42,10 @@ Public Class RepositorySessionTests
     <Fact>
     Public Sub NamedRepositoryIsCreatedAndReadBackThroughALaterSession()
         Dim db As String = RepositoryTests.NewDatabase()
-        Dim first As RepositorySession = Named(db)
+        Dim first As New RepositorySession("127.0.0.1", "sa", "pw", db)
         Dim u As New User(first) With {.ID = "jdoe"}
         u.Save()
-        Assert.Equal({"jdoe"}, Users(Named(db)))
+        Assert.Equal({"jdoe"}, Users(New RepositorySession("127.0.0.1", "sa", "pw", db)))
         Assert.True(XpoDefault.Session.IsConnected)
     End Sub
 
@@ -60,7 +57,7 @@ Public Class RepositorySessionTests
         Assert.Equal("pw", ah.AgentPassword)
         Assert.IsType(Of InvalidOperationException)(Record.Exception(Function() New RepositorySession()))
 
-        Dim made As RepositorySession = Named(db)
+        Dim made As Session = RepositoryTests.Open(db)
         Dim u As New User(made) With {.ID = "jdoe"}
         u.Groups.Add(New Group(made) With {.ID = "staff"})
         u.Save()
@@ -95,7 +92,7 @@ Public Class RepositorySessionTests
         Assert.Equal({"User"}, changed)
 
         changed.Clear()
-        Dim g As New Group(Named(db)) With {.ID = "staff"}
+        Dim g As New Group(RepositoryTests.Open(db)) With {.ID = "staff"}
         g.Save()
         tracking.Catchup()
         tracking.Catchup()
@@ -104,7 +101,7 @@ Public Class RepositorySessionTests
 
     <Fact>
     Public Sub ProxySettingsReadTheRowOfEachSetting()
-        Dim s As RepositorySession = Named(RepositoryTests.NewDatabase())
+        Dim s As Session = RepositoryTests.Open(RepositoryTests.NewDatabase())
         For Each r As (Assembly As String, Name As String, Value As String, OU As String) In {
                 ("", "ProxyIP", "proxy.local", Nothing), ("", "ProxyPort", "3128", Nothing), ("", "EnableProxy", "True", Nothing),
                 ("", "EnableSocks5Proxy", "yes", Nothing), ("", "Socks4ProxyIP", "ou.local", "ou-1"), (Nothing, "ProxyUser", "other", Nothing)}

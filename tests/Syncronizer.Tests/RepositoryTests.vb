@@ -11,12 +11,9 @@ Public Class RepositoryTests
         Return "T" & Guid.NewGuid().ToString("N")
     End Function
 
-    ''' <summary>A session on the database, opened the way RepositorySession opens one (a new data layer each time).</summary>
-    Friend Shared Function Open(ByVal db As String, Optional ByVal mode As AutoCreateOption = AutoCreateOption.DatabaseAndSchema) As Session
-        XpoDefault.DataLayer = XpoDefault.GetDataLayer(MSSqlConnectionProvider.GetConnectionString("127.0.0.1", "sa", "pw", db), mode)
-        Dim s As New Session
-        s.Connect()
-        Return s
+    ''' <summary>A session on the named repository (made when missing), with a new data layer each time.</summary>
+    Friend Shared Function Open(ByVal db As String) As Session
+        Return New RepositorySession("127.0.0.1", "sa", "pw", db)
     End Function
 
     Friend Shared Function Query(Of T)(ByVal s As Session, ByVal criteria As CriteriaOperator, ByVal ParamArray sortBy As String()) As List(Of T)
@@ -141,7 +138,11 @@ Public Class RepositoryTests
     <Fact>
     Public Sub MissingDatabaseOpenedWithSchemaAlreadyExistsFailsToConnect()
         Dim db As String = NewDatabase()
-        Assert.Throws(Of InvalidOperationException)(Sub() Open(db, AutoCreateOption.SchemaAlreadyExists))
+        ' As the configured RepositorySession opens it.
+        XpoDefault.DataLayer = XpoDefault.GetDataLayer(MSSqlConnectionProvider.GetConnectionString("127.0.0.1", "sa", "pw", db), AutoCreateOption.SchemaAlreadyExists)
+        Dim s As New Session
+        Assert.Throws(Of InvalidOperationException)(Sub() s.Connect())
+        Assert.False(s.IsConnected)
         Assert.False(File.Exists(Path.Combine(Environment.GetEnvironmentVariable("SYNCRONIZER_DATA_DIR"), db & ".xpodb")))
     End Sub
 
