@@ -204,7 +204,7 @@ Public Class SQLConnection
             DBPassword = txtUserPassword.Text
             DBUseNTAuthentication = ckUseNTAuthentication.Checked
             DBUserID = txtUserID.Text
-            If txtDefaultDatabase.Text.ToUpper.Equals(ConstUseDataBaseDefaultText) Then
+            If txtDefaultDatabase.Text.ToUpper.Equals(ConstUseDataBaseDefaultText.ToUpper) Then
                 DbDatabasename = String.Empty
             Else
                 DbDatabasename = txtDefaultDatabase.Text

@@ -1,0 +1,146 @@
+Imports System.Reflection
+Imports System.Text
+Imports System.Windows.Forms
+Imports Syncronizer.Controls
+Imports Syncronizer.UIControls
+
+''' <summary>Shows controls in a form under Xvfb and finds their parts as a user would see them.</summary>
+Friend Module ShownForms
+    ''' <summary>Shows the control in a form (so its Load handler runs), runs the check, then closes the form.</summary>
+    Sub Shown(c As Control, check As Action)
+        Using f As New Form With {.ClientSize = New System.Drawing.Size(c.Width + 20, c.Height + 20)}
+            f.Controls.Add(c)
+            f.Show()
+            Application.DoEvents()
+            check()
+        End Using
+    End Sub
+
+    Function Part(Of T As Control)(owner As Control, name As String) As T
+        Return CType(owner.Controls.Find(name, True)(0), T)
+    End Function
+
+    ''' <summary>The error mark the control's (private) ErrorProvider shows next to a part.</summary>
+    Function ErrorAt(owner As Control, name As String) As String
+        Dim ep As ErrorProvider = owner.GetType().GetProperty("ErrorProvider", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner)
+        Return ep.GetError(Part(Of Control)(owner, name))
+    End Function
+End Module
+
+Public Class ConnectionPanelsTests
+
+    <Fact>
+    Public Sub SqlPanelRequiresServerUserAndDatabase()
+        Dim p As New SQLConnection
+        Dim diag As New StringBuilder
+        Assert.False(p.ValidateInput(False, diag))
+        Assert.Equal("Server Name is not specified." & vbCr & "UserID is Required" & vbCr & "Default Database is required" & vbCr, diag.ToString())
+        Assert.Equal("Server name is required.", ErrorAt(p, "txtServerName"))
+        Assert.Equal("UserID is required.", ErrorAt(p, "txtUserID"))
+        Assert.Equal("Default Database is required.", ErrorAt(p, "txtDefaultDatabase"))
+        ' Windows authentication needs no user, and listing databases (NoDefaultDBCheck) needs no database.
+        p.DBServer = "sql1"
+        p.DBUseNTAuthentication = True
+        diag.Clear()
+        Assert.True(p.ValidateInput(True, diag))
+        Assert.False(p.ValidateInput(False, diag))
+        Assert.Equal("Default Database is required" & vbCr, diag.ToString())
+        Assert.Equal("", ErrorAt(p, "txtUserID"))
+        p.DbDatabasename = "Sync"
+        Assert.True(p.ValidateInput())
+        Assert.Equal("Sync", p.DbDatabasename)
+    End Sub
+
+    <Fact>
+    Public Sub SqlPanelUseDefaultLeavesDatabaseNameEmpty()
+        Dim p As New SQLConnection With {.DBServer = "sql1", .DBUseNTAuthentication = True}
+        Shown(p, Sub()
+                     ' Load lists "<Use Default>" first and selects it while no database is set.
+                     Assert.Equal("<Use Default>", p.DbDatabasename)
+                     Assert.True(p.ValidateInput())
+                     Assert.Equal("", p.DbDatabasename)
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SqlPanelRetestsOnlyAfterUserEdit()
+        Dim p As New SQLConnection
+        Shown(p, Sub()
+                     ' Values set by code are no edits: IsValid gives the last result without a test.
+                     p.DBServer = "sql1"
+                     Assert.False(p.IsModified)
+                     Assert.False(p.IsValid)
+                     Assert.Null(p.LastException)
+                     ' The user types a server name: the next IsValid read tests again (and stops at the missing user).
+                     Dim box As TextBox = Part(Of TextBox)(p, "txtServerName")
+                     box.SelectAll()
+                     box.Paste("sql2")
+                     Assert.True(p.IsModified)
+                     Assert.False(p.IsValid)
+                     Assert.Equal("Required Parameters are missing or incorrect.", p.LastException.Message)
+                     Assert.Equal("sql2", p.DBServer)
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ISeriesPanelValidatesAndRetestsAfterUserEdit()
+        Dim p As New iSeriesConnection
+        Dim diag As New StringBuilder
+        Assert.False(p.ValidateInput(False, diag))
+        Assert.Equal("Server Name is not specified." & vbCr & "UserID is Required" & vbCr, diag.ToString())
+        Assert.Equal("iSeries Host Name required.", ErrorAt(p, "txtServerName"))
+        ' Overriding the default library needs no user but a library, unless library prompts are off.
+        p.ISeriesConnection = New Data.iSeriesConnection With {.ISeriesServer = "as400", .ISeriesUseLibraryDefault = True}
+        diag.Clear()
+        Assert.False(p.ValidateInput(False, diag))
+        Assert.Equal("Default Library is required" & vbCr, diag.ToString())
+        Assert.Equal("Default Library is required.", ErrorAt(p, "txtdefaultlibrary"))
+        p.NoLibraryPrompts = True
+        Assert.True(p.ValidateInput())
+
+        Dim q As New iSeriesConnection
+        Shown(q, Sub()
+                     Assert.False(q.IsModified)
+                     Assert.False(q.IsValid)
+                     Assert.Equal("", ErrorAt(q, "txtUserID"))
+                     Part(Of TextBox)(q, "txtServerName").Paste("as400")
+                     Assert.True(q.IsModified)
+                     Assert.False(q.IsValid)
+                     Assert.Equal("UserID is required.", ErrorAt(q, "txtUserID"))
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SmtpPanelShowsItsFields()
+        Dim p As New SMTPConnection
+        Shown(p, Sub()
+                     Assert.Equal("25", Part(Of TextBox)(p, "txtSMTPPort").Text)
+                     Assert.Equal("*"c, Part(Of TextBox)(p, "txtSMTPUserPassword").PasswordChar)
+                     Assert.Equal("Use Default Credentials", Part(Of CheckBox)(p, "ckUseDefaultCredentials").Text)
+                     Assert.Equal("SMTP Server:", Part(Of Label)(p, "lblSMTPServer").Text)
+                     Assert.True(Part(Of Label)(p, "lblSMTPServer").Visible)
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FilterHelperAddsAnUnboundColumnPerEntry()
+        Dim choices As New Microsoft.VisualBasic.Collection
+        choices.Add("Open")
+        choices.Add("Closed")
+        Dim columns As New List(Of DevExpressFilterHelper.DevExpressFilterColumnList) From {
+            New DevExpressFilterHelper.DevExpressFilterColumnList("State", "Status", GetType(String)) With {.ColumnComboSelection = choices},
+            New DevExpressFilterHelper.DevExpressFilterColumnList("Created", "Created on", GetType(Date)),
+            New DevExpressFilterHelper.DevExpressFilterColumnList("Name", "User name", GetType(String))}
+        Dim filter As New DevExpress.XtraEditors.FilterControl
+        Call New DevExpressFilterHelper().AddUnboundColumnToList(columns, filter)
+
+        Assert.Equal({"Status", "Created on", "User name"}, filter.FilterColumns.Select(Function(c) c.ColumnCaption))
+        Assert.Equal({"State", "Created", "Name"}, filter.FilterColumns.Select(Function(c) c.FieldName))
+        Dim combo = Assert.IsType(Of DevExpress.XtraEditors.Repository.RepositoryItemComboBox)(filter.FilterColumns(0).ColumnEditor)
+        Assert.Equal(2, combo.Items.Count)
+        Assert.Equal("Closed", combo.Items(1))
+        Assert.IsType(Of DevExpress.XtraEditors.Repository.RepositoryItemDateEdit)(filter.FilterColumns(1).ColumnEditor)
+        Assert.IsType(Of DevExpress.XtraEditors.Repository.RepositoryItemTextEdit)(filter.FilterColumns(2).ColumnEditor)
+    End Sub
+
+End Class
