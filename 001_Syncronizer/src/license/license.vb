@@ -14,10 +14,10 @@ Public Class License
     Public ComponentKeys() As ComponentInfo = _
         {New ComponentInfo("Tranzactor", EnumComponents.Tranzactor, _
                            "Tranzactor"), _
-         New ComponentInfo("Tranzactor_AS2", EnumComponents.Tranzactor_AS2, _
-                           "Tranzactor AS2 Component"), _
          New ComponentInfo("Tranzactor_TL2000", EnumComponents.Tranzactor_TL2000, _
-                           "Tranzactor TL2000 Plugins")}
+                           "Tranzactor TL2000 Plugins"), _
+         New ComponentInfo("Tranzactor_AS2", EnumComponents.Tranzactor_AS2, _
+                           "Tranzactor AS2 Component")}
 
     Private _LicenseErrorMessage As String = String.Empty
 
@@ -452,7 +452,7 @@ Public Class License
         Return dlg.ShowDialog()
     End Function
 
-    Private R As ServiceReporter
+    Private R As New ServiceReporter
     Function LicenseVerify(ByVal Component As ComponentInfo) As LicenseStatusBlock
         'This function reads the activation status of the named component
         'and returns the last activated status of the button and the 

@@ -205,6 +205,12 @@ Namespace DevExpress.XtraEditors
 
     Public Class SimpleButton
         Inherits Button
+
+        Public Sub New()
+            ' The designers make buttons 21 px high; Mono's Button shows no caption below 22 px unless the text may
+            ' use the border area.
+            Padding = New Padding(0, -2, 0, -2)
+        End Sub
     End Class
 
     ''' <summary>A list box; with no data source, SelectedValue is the selected item itself.</summary>
