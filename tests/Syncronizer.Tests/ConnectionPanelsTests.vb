@@ -7,7 +7,7 @@ Imports Syncronizer.UIControls
 ''' <summary>Shows controls in a form under Xvfb and finds their parts as a user would see them.</summary>
 Friend Module ShownForms
     ''' <summary>Shows the control in a form (so its Load handler runs), runs the check, then closes the form.</summary>
-    Sub Shown(c As Control, check As Action)
+    Sub ShownInForm(c As Control, check As Action)
         Using f As New Form With {.ClientSize = New System.Drawing.Size(c.Width + 20, c.Height + 20)}
             f.Controls.Add(c)
             f.Show()
@@ -16,14 +16,14 @@ Friend Module ShownForms
         End Using
     End Sub
 
-    Function Part(Of T As Control)(owner As Control, name As String) As T
+    Function PartOf(Of T As Control)(owner As Control, name As String) As T
         Return CType(owner.Controls.Find(name, True)(0), T)
     End Function
 
     ''' <summary>The error mark the control's (private) ErrorProvider shows next to a part.</summary>
-    Function ErrorAt(owner As Control, name As String) As String
+    Function ErrorMarkOf(owner As Control, name As String) As String
         Dim ep As ErrorProvider = owner.GetType().GetProperty("ErrorProvider", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner)
-        Return ep.GetError(Part(Of Control)(owner, name))
+        Return ep.GetError(PartOf(Of Control)(owner, name))
     End Function
 End Module
 
@@ -35,9 +35,9 @@ Public Class ConnectionPanelsTests
         Dim diag As New StringBuilder
         Assert.False(p.ValidateInput(False, diag))
         Assert.Equal("Server Name is not specified." & vbCr & "UserID is Required" & vbCr & "Default Database is required" & vbCr, diag.ToString())
-        Assert.Equal("Server name is required.", ErrorAt(p, "txtServerName"))
-        Assert.Equal("UserID is required.", ErrorAt(p, "txtUserID"))
-        Assert.Equal("Default Database is required.", ErrorAt(p, "txtDefaultDatabase"))
+        Assert.Equal("Server name is required.", ErrorMarkOf(p, "txtServerName"))
+        Assert.Equal("UserID is required.", ErrorMarkOf(p, "txtUserID"))
+        Assert.Equal("Default Database is required.", ErrorMarkOf(p, "txtDefaultDatabase"))
         ' Windows authentication needs no user, and listing databases (NoDefaultDBCheck) needs no database.
         p.DBServer = "sql1"
         p.DBUseNTAuthentication = True
@@ -45,7 +45,7 @@ Public Class ConnectionPanelsTests
         Assert.True(p.ValidateInput(True, diag))
         Assert.False(p.ValidateInput(False, diag))
         Assert.Equal("Default Database is required" & vbCr, diag.ToString())
-        Assert.Equal("", ErrorAt(p, "txtUserID"))
+        Assert.Equal("", ErrorMarkOf(p, "txtUserID"))
         p.DbDatabasename = "Sync"
         Assert.True(p.ValidateInput())
         Assert.Equal("Sync", p.DbDatabasename)
@@ -54,7 +54,7 @@ Public Class ConnectionPanelsTests
     <Fact>
     Public Sub SqlPanelUseDefaultLeavesDatabaseNameEmpty()
         Dim p As New SQLConnection With {.DBServer = "sql1", .DBUseNTAuthentication = True}
-        Shown(p, Sub()
+        ShownInForm(p, Sub()
                      ' Load lists "<Use Default>" first and selects it while no database is set.
                      Assert.Equal("<Use Default>", p.DbDatabasename)
                      Assert.True(p.ValidateInput())
@@ -65,14 +65,14 @@ Public Class ConnectionPanelsTests
     <Fact>
     Public Sub SqlPanelRetestsOnlyAfterUserEdit()
         Dim p As New SQLConnection
-        Shown(p, Sub()
+        ShownInForm(p, Sub()
                      ' Values set by code are no edits: IsValid gives the last result without a test.
                      p.DBServer = "sql1"
                      Assert.False(p.IsModified)
                      Assert.False(p.IsValid)
                      Assert.Null(p.LastException)
                      ' The user types a server name: the next IsValid read tests again (and stops at the missing user).
-                     Dim box As TextBox = Part(Of TextBox)(p, "txtServerName")
+                     Dim box As TextBox = PartOf(Of TextBox)(p, "txtServerName")
                      box.SelectAll()
                      box.Paste("sql2")
                      Assert.True(p.IsModified)
@@ -88,37 +88,37 @@ Public Class ConnectionPanelsTests
         Dim diag As New StringBuilder
         Assert.False(p.ValidateInput(False, diag))
         Assert.Equal("Server Name is not specified." & vbCr & "UserID is Required" & vbCr, diag.ToString())
-        Assert.Equal("iSeries Host Name required.", ErrorAt(p, "txtServerName"))
+        Assert.Equal("iSeries Host Name required.", ErrorMarkOf(p, "txtServerName"))
         ' Overriding the default library needs no user but a library, unless library prompts are off.
         p.ISeriesConnection = New Data.iSeriesConnection With {.ISeriesServer = "as400", .ISeriesUseLibraryDefault = True}
         diag.Clear()
         Assert.False(p.ValidateInput(False, diag))
         Assert.Equal("Default Library is required" & vbCr, diag.ToString())
-        Assert.Equal("Default Library is required.", ErrorAt(p, "txtdefaultlibrary"))
+        Assert.Equal("Default Library is required.", ErrorMarkOf(p, "txtdefaultlibrary"))
         p.NoLibraryPrompts = True
         Assert.True(p.ValidateInput())
 
         Dim q As New iSeriesConnection
-        Shown(q, Sub()
+        ShownInForm(q, Sub()
                      Assert.False(q.IsModified)
                      Assert.False(q.IsValid)
-                     Assert.Equal("", ErrorAt(q, "txtUserID"))
-                     Part(Of TextBox)(q, "txtServerName").Paste("as400")
+                     Assert.Equal("", ErrorMarkOf(q, "txtUserID"))
+                     PartOf(Of TextBox)(q, "txtServerName").Paste("as400")
                      Assert.True(q.IsModified)
                      Assert.False(q.IsValid)
-                     Assert.Equal("UserID is required.", ErrorAt(q, "txtUserID"))
+                     Assert.Equal("UserID is required.", ErrorMarkOf(q, "txtUserID"))
                  End Sub)
     End Sub
 
     <Fact>
     Public Sub SmtpPanelShowsItsFields()
         Dim p As New SMTPConnection
-        Shown(p, Sub()
-                     Assert.Equal("25", Part(Of TextBox)(p, "txtSMTPPort").Text)
-                     Assert.Equal("*"c, Part(Of TextBox)(p, "txtSMTPUserPassword").PasswordChar)
-                     Assert.Equal("Use Default Credentials", Part(Of CheckBox)(p, "ckUseDefaultCredentials").Text)
-                     Assert.Equal("SMTP Server:", Part(Of Label)(p, "lblSMTPServer").Text)
-                     Assert.True(Part(Of Label)(p, "lblSMTPServer").Visible)
+        ShownInForm(p, Sub()
+                     Assert.Equal("25", PartOf(Of TextBox)(p, "txtSMTPPort").Text)
+                     Assert.Equal("*"c, PartOf(Of TextBox)(p, "txtSMTPUserPassword").PasswordChar)
+                     Assert.Equal("Use Default Credentials", PartOf(Of CheckBox)(p, "ckUseDefaultCredentials").Text)
+                     Assert.Equal("SMTP Server:", PartOf(Of Label)(p, "lblSMTPServer").Text)
+                     Assert.True(PartOf(Of Label)(p, "lblSMTPServer").Visible)
                  End Sub)
     End Sub
 
