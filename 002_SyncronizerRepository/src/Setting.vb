@@ -12,6 +12,7 @@ End Enum
 ''' Values are distinct powers of two, so they combine bitwise.
 ''' </summary>
 Public Enum TargetType As Integer
+    None = 0
     Windows = 1
     iSeries = 2
     RealVision = 4

@@ -1,16 +1,21 @@
 ''' <summary>
-''' Values are explicit, so member order sets nothing; 2, 6 and 13 are unused.
+''' Values are explicit, so member order sets nothing; 6 and 13 are unused.
 ''' </summary>
 Public Enum TransactionType
    ChangePassword = 1
+   ResetPassword = ChangePassword
+   CreateUser = 2
    UpdateUser = 3
    AddAccess = 4
    UpdateAccess = 5
    RemoveAccess = 7
    EnableUser = 8
+   UnlockUser = EnableUser
    DisableUser = 9
+   LockUser = DisableUser
    RemoveUser = 10
    AddMembership = 11
+   AddGroup = AddMembership
    RemoveMembership = 12
    LinkUser = 23
    UnlinkUser = 24

@@ -127,7 +127,7 @@ Public Class PluginiSeries
     Public Function Create(ByVal password As String) As Boolean
 
         Dim cmd As String
-        cmd = "CRTUSRPRF USRPRF(" & ID.Trim & ") PASSWORD(" & password.Trim & ") STATUS(*DISABLED) LMTCPB(*YES) TEXT(''Created via Active Directory'')"
+        cmd = "CRTUSRPRF USRPRF(" & ID.Trim & ") PASSWORD(" & password.Trim & ") STATUS(*DISABLED) LMTCPB(*YES) TEXT('Created via Active Directory')"
 
         ' Verify incoming ID and password
         If ID.Trim() = String.Empty Or password = String.Empty Then
@@ -268,8 +268,9 @@ Public Class PluginiSeries
             End Try
 
             ' This queries the server again, so a profile created just above is included. When the
-            ' profile is still missing, nothing below runs and targetsuccess stays False.
-            If UserExists Then
+            ' profile is still missing, nothing below runs and targetsuccess stays False, except for
+            ' RemoveUser, where a missing profile counts as success.
+            If _Transaction.Type = TransactionType.RemoveUser OrElse UserExists Then
                 Select Case Transaction.Type
                     Case TransactionType.ResetPassword
                         ' With password sync on, the directory password is pushed. Otherwise a
@@ -458,7 +459,7 @@ Public Class PluginiSeries
             End If
 
             ' Return operation success
-            Return ssessionSuccess
+            Return targetsuccess
         End If
 
     End Function
@@ -629,7 +630,6 @@ Public Class PluginiSeries
         _Transaction = Transaction
         _User = user
         _Connection = GetIseriesConnection()
-        _UserExists = UserExists
 
     End Sub
 

@@ -197,6 +197,9 @@ CREATE TABLE IF NOT EXISTS rvaarel1 (
   aaix2 CHAR(30) NOT NULL DEFAULT '', aaix3 CHAR(30) NOT NULL DEFAULT '', aaix4 CHAR(30) NOT NULL DEFAULT '',
   aaix5 CHAR(30) NOT NULL DEFAULT '', aaix6 CHAR(30) NOT NULL DEFAULT '', aaix7 CHAR(30) NOT NULL DEFAULT '',
   aaactv CHAR(1) NOT NULL DEFAULT '');
+-- document types: type code, description, active flag (non-blank = active)
+CREATE TABLE IF NOT EXISTS rvdoctpf (
+  dtcode CHAR(10) PRIMARY KEY, dtdesc CHAR(30) NOT NULL DEFAULT '', dtactv CHAR(1) NOT NULL DEFAULT '');
 -- index values of a system: system, index, value
 CREATE TABLE IF NOT EXISTS rvsysvpf (
   rvsys CHAR(1) NOT NULL DEFAULT '', rvindx CHAR(2) NOT NULL DEFAULT '', rvvalu CHAR(30) NOT NULL DEFAULT '');

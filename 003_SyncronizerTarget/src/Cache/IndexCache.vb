@@ -159,7 +159,7 @@ Public Class IndexCache
                                                 End If
                                             End If
                                         Case 7
-                                            If .GetString(9) IsNot Nothing Then
+                                            If .GetString(8) IsNot Nothing Then
                                                 If .GetString(8).Trim <> String.Empty Then
                                                     oData.Description = .GetString(8).Trim
                                                 End If
@@ -246,7 +246,7 @@ Public Class IndexCache
 
                                 ' Only indexes with a description are stored. Blank ones are
                                 ' dropped without being saved.
-                                If Idx.Description.Trim <> String.Empty Then
+                                If Idx.Description IsNot Nothing AndAlso Idx.Description.Trim <> String.Empty Then
                                     Idx.Save()
                                 End If
                             Next
