@@ -22,7 +22,7 @@ Public Class OUConfigurationContainer
         For Each page As DevExpress.XtraTab.XtraTabPage In tabAnalyzer.TabPages
             ' Tabs titled Agent or MMC are never applied here, nor are empty tabs.
             If page.Text <> "Agent" AndAlso page.Text <> "MMC" AndAlso page.Controls.Count > 0 Then
-                For Each c As Windows.Forms.Control In page.Controls
+                For Each c As Control In page.Controls
                     If GetType(IConfigurationControl).IsAssignableFrom(c.GetType) Then
                         Try
                             CType(c, IConfigurationControl).Apply()

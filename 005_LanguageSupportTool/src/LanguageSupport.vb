@@ -14,8 +14,8 @@ Public Class LanguageSupport
     Inherits System.Windows.Forms.UserControl
     Implements Syncronizer.Target.IConfigurationControl
 
-    Private codes As Dictionary(Of String, String)
-    Private guid As Guid
+    Private codes As New Dictionary(Of String, String)
+    Private guid As New Guid("{011c3894-c2fd-4d9a-a30b-bca5f6a3aee5}")
 
     Public Event ForceRefresh As Syncronizer.Target.IConfigurationControl.ForceRefreshEventHandler Implements Syncronizer.Target.IConfigurationControl.ForceRefresh
 
@@ -171,12 +171,14 @@ Public Class LanguageSupport
             ' does not shift the names of all later ones.
             installedCount += 1
         Next
+        ' The lists are filled, so the buttons and lists the designer disabled can be used now.
+        For Each c As Control In Controls : c.Enabled = True : Next
     End Sub
 
     Public Property xpoSession As DevExpress.Xpo.Session Implements Syncronizer.Target.IConfigurationControl.xpoSession
 
     Private _SQLServer As Object
-    Public Property SqlServer As String
+    Public Property SqlServer As String Implements Syncronizer.Target.IConfigurationControl.SqlServer
         Get
             Return _SQLServer
         End Get
@@ -186,7 +188,7 @@ Public Class LanguageSupport
     End Property
 
     Private _SQLUserID As Object
-    Public Property SqlUserID As String
+    Public Property SqlUserID As String Implements Syncronizer.Target.IConfigurationControl.SqlUserID
         Get
             Return _SQLUserID
         End Get
@@ -196,7 +198,7 @@ Public Class LanguageSupport
     End Property
 
     Private _SQLPassword As Object
-    Public Property SqlPassword As String
+    Public Property SqlPassword As String Implements Syncronizer.Target.IConfigurationControl.SqlPassword
         Get
             Return _SQLPassword
         End Get
@@ -206,7 +208,7 @@ Public Class LanguageSupport
     End Property
 
     Private _SQLDB As Object
-    Public Property SqlDB As String
+    Public Property SqlDB As String Implements Syncronizer.Target.IConfigurationControl.SqlDB
         Get
             Return _SQLDB
         End Get

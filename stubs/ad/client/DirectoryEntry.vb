@@ -224,6 +224,14 @@ Namespace System.DirectoryServices
             Close()
         End Sub
 
+        ' As ADSI releases an object's connection when the object is collected.
+        Protected Overrides Sub Finalize()
+            Try
+                Close()
+            Catch
+            End Try
+        End Sub
+
         ' --- for the other stand-in classes ---
 
         Friend ReadOnly Property IsNew() As Boolean

@@ -39,6 +39,9 @@ Namespace System.DirectoryServices
             If String.IsNullOrEmpty(server) Then server = "localhost"
             Dim host() As String = server.Split(":"c)
             Dim c As New LdapConnection()
+            ' Its own finalizer races with the connection's reader thread and can end the process (seen); the
+            ' DirectoryEntry holding it disconnects it instead.
+            GC.SuppressFinalize(c)
             Try
                 c.Connect(host(0), If(host.Length > 1, Integer.Parse(host(1)), 389))
                 If Not String.IsNullOrEmpty(user) Then
