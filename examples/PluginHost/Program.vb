@@ -4,7 +4,7 @@
 '   PluginHost [<OU distinguished name>]      (default OU=Sales,DC=example,DC=com)
 Module Program
     Sub Main(ByVal args As String())
-        Dim session As New Syncronizer.Repository.RepositorySession()
+        Dim session As DevExpress.Xpo.Session = New Syncronizer.Repository.RepositorySession()
         Dim settings As New Syncronizer.Agent.Common.AgentHelper(False)
         settings.LoadConfigurationFromRegistry()
         Dim ouName As String = If(args.Length > 0, args(0), "OU=Sales,DC=example,DC=com")
