@@ -25,6 +25,22 @@ Friend Module ShownForms
         Dim ep As ErrorProvider = owner.GetType().GetProperty("ErrorProvider", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner)
         Return ep.GetError(PartOf(Of Control)(owner, name))
     End Function
+    ''' <summary>Clicks the test button of the panel's server box; the message boxes it opens are closed by a timer and
+    ''' returned as {caption, text}.</summary>
+    Function TestButtonBoxes(panel As Control) As String()()
+        Dim boxes As New List(Of String())
+        Using closer As New Timer With {.Interval = 100}
+            AddHandler closer.Tick, Sub()
+                                        For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToArray()
+                                            boxes.Add({box.Text, CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))})
+                                            box.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            PartOf(Of TextBox)(panel, "txtServerName").Controls.OfType(Of Button)().Single().PerformClick()
+        End Using
+        Return boxes.ToArray()
+    End Function
 End Module
 
 Public Class ConnectionPanelsTests
@@ -107,6 +123,39 @@ Public Class ConnectionPanelsTests
                      Assert.True(q.IsModified)
                      Assert.False(q.IsValid)
                      Assert.Equal("UserID is required.", ErrorMarkOf(q, "txtUserID"))
+                 End Sub)
+    End Sub
+
+    ' Against the SQL Server stand-in (stubs/sqlserver, login syncadmin).
+    <Fact>
+    Public Sub SqlPanelTestsConnectionAndListsDatabases()
+        Dim p As New SQLConnection With {.DBServer = "127.0.0.1," & Environment.GetEnvironmentVariable("SYNC_SQLSERVER_PORT"), .DBUserID = "syncadmin", .DBPassword = "Syncr0nizer!"}
+        ShownInForm(p, Sub()
+                     Assert.Equal({New String() {"SQL Connection-Test SQL Connection", "Connection Established"}}, TestButtonBoxes(p))
+                     Dim box As ComboBox = PartOf(Of ComboBox)(p, "txtDefaultDatabase")
+                     box.Focus()
+                     Assert.Equal({"<Use Default>", "master", "tempdb", "model", "msdb"}, box.Items.Cast(Of String)().Take(5))
+                     ' The first test took "<Use Default>" out of the box (the server's default): the user picks one.
+                     box.SelectedIndex = 1
+                     p.DBPassword = "wrong"
+                     Dim failed As String()() = TestButtonBoxes(p)
+                     Assert.Equal("SQL Connection-Test SQL Connection", failed.Single()(0))
+                     Assert.StartsWith("Connection Failed" & vbCr & vbCr & "Login failed for user 'syncadmin'.", failed(0)(1))
+                 End Sub)
+    End Sub
+
+    ' Against the IBM i stand-in (stubs/iseries, settings SYNC_ISERIES_*).
+    <Fact>
+    Public Sub ISeriesPanelTestsConnection()
+        Dim p As New iSeriesConnection With {.ISeriesConnection = New Data.iSeriesConnection(Environment.GetEnvironmentVariable("SYNC_ISERIES_HOST"), Environment.GetEnvironmentVariable("SYNC_ISERIES_USER"), "wrong")}
+        ShownInForm(p, Sub()
+                     Dim failed As String()() = TestButtonBoxes(p)
+                     Assert.Equal("iSeries Connection", failed.Single()(0))
+                     Assert.StartsWith("Connection Failed ERROR [08001]", failed(0)(1))
+                     Assert.Contains("password authentication failed", failed(0)(1))
+                     ' The corrected password is used by the next test.
+                     PartOf(Of TextBox)(p, "txtUserPassword").Text = Environment.GetEnvironmentVariable("SYNC_ISERIES_PASSWORD")
+                     Assert.Equal({New String() {"iSeries Connection", "Connection Established"}}, TestButtonBoxes(p))
                  End Sub)
     End Sub
 

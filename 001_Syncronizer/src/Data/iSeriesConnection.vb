@@ -285,6 +285,7 @@ Public Class iSeriesConnection
             End If
 
             If Not Connected AndAlso Not sqlConnection.State = ConnectionState.Closed Then sqlConnection.Close()
+            sqlConnection.ConnectionString = GetConnectionString()
             sqlConnection.Open()
             If Connected Then Return True
 
