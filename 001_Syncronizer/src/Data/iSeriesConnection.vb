@@ -195,8 +195,8 @@ Public Class iSeriesConnection
         _LastException = Nothing
 
         Try
-            ' The connection string is read only when the connection object is created. Changing
-            ' server, user or password has no effect until sqlConnection is set back to Nothing.
+            ' Here the connection string is read only when the connection object is created; a
+            ' changed server, user or password takes effect at the next Connect.
             If sqlConnection Is Nothing Then sqlConnection = New Odbc.OdbcConnection(GetConnectionString())
             ' Not connected and not Closed means Broken. Closing it first lets Open be called
             ' again.
