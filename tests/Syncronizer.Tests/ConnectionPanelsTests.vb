@@ -28,6 +28,10 @@ Friend Module ShownForms
     ''' <summary>Clicks the test button of the panel's server box; the message boxes it opens are closed by a timer and
     ''' returned as {caption, text}.</summary>
     Function TestButtonBoxes(panel As Control) As String()()
+        Return UiThread.Run(Function() TestButtonBoxesHere(panel))
+    End Function
+
+    Private Function TestButtonBoxesHere(panel As Control) As String()()
         Dim boxes As New List(Of String())
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()

@@ -27,6 +27,10 @@ Public Class LicenseTests
     ''' <summary>Runs showModal; once a T is up, drive(it) runs and the T is closed. Message boxes opened meanwhile are
     ''' closed and their captions collected in boxes (by a second timer: Mono does not re-enter a busy timer).</summary>
     Private Shared Function Modal(Of T As Form)(showModal As Func(Of DialogResult), drive As Action(Of T), boxes As List(Of String)) As DialogResult
+        Return UiThread.Run(Function() ModalHere(showModal, drive, boxes))
+    End Function
+
+    Private Shared Function ModalHere(Of T As Form)(showModal As Func(Of DialogResult), drive As Action(Of T), boxes As List(Of String)) As DialogResult
         Dim failure As Exception = Nothing
         Dim driven As Boolean
         Using driver As New Timer With {.Interval = 100}, closer As New Timer With {.Interval = 100}

@@ -80,26 +80,9 @@ Public Class ServiceTests
         Assert.True(WaitFor(Function() Not Application.OpenForms.OfType(Of WindowsServiceConsole)().Any()))
     End Sub
 
-    ' Shutdown calls Application.Exit, which under Mono ends the message loops of the calling
-    ' thread: keep it off the thread that later tests show their dialogs on.
-    Private Shared Sub OnOwnThread(work As Action)
-        Dim failure As Exception = Nothing
-        Dim t As New Threading.Thread(Sub()
-                                          Try
-                                              work()
-                                          Catch ex As Exception
-                                              failure = ex
-                                          End Try
-                                      End Sub)
-        t.Start()
-        t.Join()
-        If failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
-    End Sub
-
     <Fact>
     Public Sub WorkerWaitsBetweenTicksAndRestartRunsItAgain()
         AsProgram()
-        OnOwnThread(Sub()
         Dim svc As New TickService()
         svc.Start()
         Threading.Thread.Sleep(2500)
@@ -116,7 +99,6 @@ Public Class ServiceTests
         ticks = svc.Ticks
         Threading.Thread.Sleep(1500)
         Assert.Equal(ticks, svc.Ticks)
-                    End Sub)
     End Sub
 
     ' Calls the protected service entry points, as the service host does.
@@ -142,7 +124,7 @@ Public Class ServiceTests
         host.StartIt()
         Assert.True(WaitFor(Function() sw.ToString.Contains("tick 2")))
         Assert.Contains("TickWrapped started", sw.ToString)
-        OnOwnThread(AddressOf host.StopIt)
+        host.StopIt()
         Assert.Contains("worker stopped", sw.ToString)
 
         ' A class that is no IServiceControl starts nothing, and stopping it does nothing.
