@@ -1,5 +1,7 @@
 Imports System.IO
 Imports Microsoft.Win32
+Imports DevExpress.Xpo
+Imports DevExpress.Xpo.DB
 Imports Syncronizer.Data
 Imports Syncronizer.Windows
 
@@ -88,6 +90,41 @@ Public Class SQLConnectionTests
             Assert.Equal("Data Source=srv1;Initial Catalog=Repo;User=user1;Password=pw1;", loaded.ConnectionString)
         Next
         Assert.True(New SQLConnection().GetConfiguration("srv1", "Repo", False, "user1", "pw1", 3))
+    End Sub
+
+    ' XPOUtilities: a session over a SQL login whose saved objects a later session reads back. The server holds only
+    ' the databases made before (here through XPO); a wrong password gives Nothing.
+    <Fact>
+    Public Sub XpoConnectionSavesAndReadsBackObjects()
+        Dim l As String() = Login()
+        Dim db As String = "SqlXpo" & Guid.NewGuid().ToString("N")
+        XpoDefault.GetDataLayer(MSSqlConnectionProvider.GetConnectionString(Server, l(0), l(1), db), AutoCreateOption.DatabaseAndSchema).UpdateSchema(False)
+        Dim s As Session = New XPOUtilities().GetXPOConnection(Server, l(0), l(1), db)
+        Assert.True(s.IsConnected)
+        Dim state As New Common.ApplicationUserState(s) With {.ApplicationName = "Sync", .UserId = "jdoe", .WindowWidth = 640}
+        state.Save()
+        Dim back As Common.ApplicationUserState = New XPCollection(Of Common.ApplicationUserState)(New XPOUtilities().GetXPOConnection(Server, l(0), l(1), db)).Single()
+        Assert.Equal({"Sync", "jdoe", "640"}, {back.ApplicationName, back.UserId, CStr(back.WindowWidth)})
+        Assert.Null(New XPOUtilities().GetXPOConnection(Server, l(0), l(1) & "-wrong", db))
+    End Sub
+
+    ' WindowsShellex: the connection data kept in the directory (AD stand-in) opens a connection. The kept data drops
+    ' commas, so the server has no port: the stand-in's default 1433.
+    <Fact>
+    Public Sub DirectoryConnectionDataOpensAConnection()
+        Dim l As String() = Login()
+        Dim shellex As New WindowsShellex With {.AdministratorUserID = "EXAMPLE\Administrator", .AdministratorPassword = "Passw0rd!", .ActiveDirectoryDomain = "example.com"}
+        Assert.True(shellex.SetActiveDirectorySQLConnectionData("127.0.0.1", l(0), l(1), "master"))
+        Dim cn As SqlClient.SqlConnection = shellex.GetActiveDirectorySQLConnection()
+        Assert.Equal(ConnectionState.Open, cn.State)
+        cn.Close()
+        cn = shellex.GetActiveDirectorySQLConnection(True)
+        Assert.Equal(ConnectionState.Open, cn.State)
+        Assert.EndsWith("Pooling=True;", shellex.SQLConnectionString)
+        cn.Close()
+        Assert.True(shellex.SetActiveDirectorySQLConnectionData("127.0.0.1", l(0), l(1) & "-wrong", "master"))
+        Assert.Null(shellex.GetActiveDirectorySQLConnection())
+        Assert.IsType(Of SqlClient.SqlException)(shellex.GetLastException())
     End Sub
 
 End Class
