@@ -16,10 +16,18 @@ Public Class CommonTests
             Assert.True(s.Length > 0)
         End Using
         Assert.Null(tool.GetManifestResourceStream("Missing.resources"))
-        ' The test host has no entry assembly: the example service becomes it (its service branch returns at once).
-        Dim example As String = New Uri(GetType(ExampleService.TickService).Assembly.CodeBase).LocalPath
-        If Reflection.Assembly.GetEntryAssembly Is Nothing Then AppDomain.CurrentDomain.ExecuteAssembly(example, New String() {})
-        Assert.Equal(Path.GetDirectoryName(example), info.GetEntryAssemblyPath)
+        ' The tests' domain has no entry assembly: in a domain of its own the repository example becomes it (it lists
+        ' the configured repository's users, or says there is none). Running it in the tests' domain, or unloading
+        ' its domain, makes Mono abort the test host at a later directory test (ThreadAbortException assertion).
+        Dim example As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Repository.exe")
+        Dim domain As AppDomain = AppDomain.CreateDomain("entry", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        domain.ExecuteAssembly(example, New String() {})
+        domain.DoCallBack(AddressOf KeepEntryPath)
+        Assert.Equal(Path.GetDirectoryName(example), CStr(domain.GetData("path")))
+    End Sub
+
+    Private Shared Sub KeepEntryPath()
+        AppDomain.CurrentDomain.SetData("path", New AssemblyInfo().GetEntryAssemblyPath)
     End Sub
 
     <Fact>
