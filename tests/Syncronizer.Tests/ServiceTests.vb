@@ -53,14 +53,35 @@ Public Class ServiceTests
     ' The example program, where its build put it (tests run from shadow copies).
     Private Shared ReadOnly Example As String = New Uri(GetType(TickService).Assembly.CodeBase).LocalPath
 
-    ' Makes the example the entry assembly of the tests' domain, as when it runs: its service
-    ' branch, which outside a service host (mono-service) returns at once.
-    Private Shared Sub AsProgram()
-        If Reflection.Assembly.GetEntryAssembly Is Nothing Then AppDomain.CurrentDomain.ExecuteAssembly(Example, New String() {})
+    ' The example runs in a domain of its own, where it is the entry assembly as when it runs (its
+    ' service branch, which outside a service host (mono-service) returns at once). Running it in
+    ' the tests' domain makes Mono abort the test host at a later Thread.Abort (the LDAP client's).
+    Private Shared ReadOnly ProgramDomain As New Lazy(Of AppDomain)(Function()
+                                                                       Dim d As AppDomain = AppDomain.CreateDomain("ExampleService", Nothing, AppDomain.CurrentDomain.SetupInformation)
+                                                                       d.ExecuteAssembly(Example, New String() {})
+                                                                       Return d
+                                                                   End Function)
+
+    ' Runs a test body in the program's domain, then gives back that domain's console and drops
+    ' the trace listeners the services added.
+    Private Shared Sub InProgram(body As CrossAppDomainDelegate)
+        ProgramDomain.Value.DoCallBack(body)
+        ProgramDomain.Value.DoCallBack(AddressOf ResetDomain)
+    End Sub
+
+    Private Shared Sub ResetDomain()
+        Console.SetOut(New StreamWriter(Console.OpenStandardOutput()) With {.AutoFlush = True})
+        For Each l As TraceListener In Trace.Listeners.Cast(Of TraceListener).Where(Function(x) Not TypeOf x Is DefaultTraceListener).ToList()
+            Trace.Listeners.Remove(l) : l.Close()
+        Next
     End Sub
 
     <Fact>
     Public Sub ConsoleProgramShowsWorkAndStopsOnQ()
+        InProgram(AddressOf ConsoleProgram)
+    End Sub
+
+    Private Shared Sub ConsoleProgram()
         Dim log As String = LogOf(Example)
         AppDomain.CurrentDomain.ExecuteAssembly(Example, New String() {"/console"})
         Dim console As WindowsServiceConsole = Nothing
@@ -82,7 +103,10 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub WorkerWaitsBetweenTicksAndRestartRunsItAgain()
-        AsProgram()
+        InProgram(AddressOf WorkerAndRestart)
+    End Sub
+
+    Private Shared Sub WorkerAndRestart()
         Dim svc As New TickService()
         svc.Start()
         Threading.Thread.Sleep(2500)
@@ -117,9 +141,12 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub ServiceWrapperStartsAndStopsTheNamedClass()
+        InProgram(AddressOf WrappedService)
+    End Sub
+
+    Private Shared Sub WrappedService()
         Dim sw As New StringWriter()
         Trace.Listeners.Add(New TextWriterTraceListener(sw))
-        AsProgram()
         Dim host As New Host(Example, "ExampleService.TickService")
         host.StartIt()
         Assert.True(WaitFor(Function() sw.ToString.Contains("tick 2")))
