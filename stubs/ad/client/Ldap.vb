@@ -38,7 +38,7 @@ Namespace System.DirectoryServices
             Dim server As String = Environment.GetEnvironmentVariable("SYNC_AD_SERVER")
             If String.IsNullOrEmpty(server) Then server = "localhost"
             Dim host() As String = server.Split(":"c)
-            Dim c As New LdapConnection()
+            Dim c As New QuietLdapConnection()
             Try
                 c.Connect(host(0), If(host.Length > 1, Integer.Parse(host(1)), 389))
                 If Not String.IsNullOrEmpty(user) Then
@@ -243,6 +243,28 @@ Namespace System.DirectoryServices
             _syntaxes = syntax
             Return syntax
         End Function
+
+    End Class
+
+    ' Novell's shutdown of a connection races its own reader thread, which ends as the server closes the
+    ' connection after the unbind (NullReferenceException; on the finalizer thread it ends the process). The
+    ' connection is closed by then, so the error is dropped, whether Close or the collector closes it.
+    Friend Class QuietLdapConnection
+        Inherits LdapConnection
+
+        Public Overrides Sub Disconnect()
+            Try
+                MyBase.Disconnect()
+            Catch ex As NullReferenceException
+            End Try
+        End Sub
+
+        Protected Overrides Sub Finalize()
+            Try
+                MyBase.Finalize()
+            Catch ex As NullReferenceException
+            End Try
+        End Sub
 
     End Class
 
