@@ -19,8 +19,8 @@ Public Class CommonTests
         ' The tests' domain has no entry assembly: in a domain of its own the repository example becomes it (it lists
         ' the configured repository's users, or says there is none). Running it in the tests' domain, or unloading
         ' its domain, makes Mono abort the test host at a later directory test (ThreadAbortException assertion).
-        Dim example As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Repository.exe")
-        Dim domain As AppDomain = AppDomain.CreateDomain("entry", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Dim example As String = Path.Combine(TestBin, "Repository.exe")
+        Dim domain As AppDomain = NewDomain("entry")
         domain.ExecuteAssembly(example, New String() {})
         domain.DoCallBack(AddressOf KeepEntryPath)
         Assert.Equal(Path.GetDirectoryName(example), CStr(domain.GetData("path")))

@@ -99,7 +99,7 @@ Public Class PluginHostTests
     <Fact>
     Public Sub UnlicensedTabIsHiddenOnForceRefresh()
         Dim copy As String = PluginsFolder & "Syncronizer.Target.UnlicensedTab.dll"
-        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Syncronizer.Target.UnlicensedTab.dll"), copy, True)
+        File.Copy(Path.Combine(TestBin, "Syncronizer.Target.UnlicensedTab.dll"), copy, True)
         Try
             Using host As OUConfigurationContainer = ShownHost()
                 Dim unlicensed As XtraTabPage = TabOf(host, "Licensed Feature")

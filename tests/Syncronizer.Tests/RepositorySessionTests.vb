@@ -29,7 +29,7 @@ Public Class RepositorySessionTests
 
     ''' <summary>Runs the example program (another process, same settings); returns what it printed.</summary>
     Private Shared Function RunExample(ByVal ParamArray args As String()) As String
-        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Repository.exe")
+        Dim exe As String = Path.Combine(TestBin, "Repository.exe")
         Dim start As New ProcessStartInfo("mono", """" & exe & """ " & String.Join(" ", args)) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         Using p As Process = Process.Start(start)
             Dim output As String = p.StandardOutput.ReadToEnd() & p.StandardError.ReadToEnd()

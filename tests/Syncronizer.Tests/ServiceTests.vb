@@ -57,7 +57,7 @@ Public Class ServiceTests
     ' service branch, which outside a service host (mono-service) returns at once). Running it in
     ' the tests' domain makes Mono abort the test host at a later Thread.Abort (the LDAP client's).
     Private Shared ReadOnly ProgramDomain As New Lazy(Of AppDomain)(Function()
-                                                                       Dim d As AppDomain = AppDomain.CreateDomain("ExampleService", Nothing, AppDomain.CurrentDomain.SetupInformation)
+                                                                       Dim d As AppDomain = NewDomain("ExampleService")
                                                                        d.ExecuteAssembly(Example, New String() {})
                                                                        Return d
                                                                    End Function)

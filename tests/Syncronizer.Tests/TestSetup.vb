@@ -22,3 +22,13 @@ Friend Module UiThread
         Return result
     End Function
 End Module
+
+Friend Module TestPaths
+    ''' <summary>The tests' build folder (the test host runs them in its own domain and folder, see xunit.runner.json).</summary>
+    ReadOnly Property TestBin As String = IO.Path.GetDirectoryName(GetType(TestPaths).Assembly.Location)
+
+    ''' <summary>A domain whose base is the tests' build folder.</summary>
+    Function NewDomain(name As String) As AppDomain
+        Return AppDomain.CreateDomain(name, Nothing, New AppDomainSetup With {.ApplicationBase = TestBin})
+    End Function
+End Module
