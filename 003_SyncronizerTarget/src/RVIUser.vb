@@ -245,8 +245,7 @@ Public Class RVIUser
             Reader.Close()
             Reader = Nothing
             GC.Collect()
-            ' AddUserToDefaultGroup returns False when the membership already exists, so that case
-            ' also raises here. The RVIINSPF row inserted above stays in place when it does.
+            ' The RVIINSPF row inserted above stays in place when adding the membership fails.
             If AddUserToDefaultGroup(Id.ToUpper.Trim) = True Then
                 Return True
             Else
@@ -306,12 +305,11 @@ Public Class RVIUser
             GC.Collect()
             Return False
         End If
-        ' An existing membership ends here with False, unlike AddUserToGroup, which returns True
-        ' in that case.
+        ' An existing membership counts as success, as it does in AddUserToGroup.
         Reader.Close()
         Reader = Nothing
         GC.Collect()
-        Return False
+        Return True
     End Function
 
     ''' <summary>

@@ -203,6 +203,41 @@ Public Class ISeriesTests
     End Sub
 
     <Fact>
+    Public Sub RemoveStoredProceduresSendsTheDropWhenConnected()
+        Dim log As String = IO.Path.Combine(Environment.GetEnvironmentVariable("SYNC_ISERIES_DIR"), "postgres.log")
+        Dim drops As Func(Of Integer) = Function() IO.File.ReadAllText(log).Split({"DROP FUNCTION STARSQL.DOCMD"}, StringSplitOptions.None).Length
+        Dim c As iSeriesConnection = Connect()
+        Dim before As Integer = drops()
+        Assert.True(c.RemoveISeriesStoredProcedures())
+        Assert.True(drops() > before)
+        Assert.False(c.Connected)
+    End Sub
+
+    <Fact>
+    Public Sub DefaultLibraryLeavesQuotedTextAndQualifiesEachTable()
+        Dim c As iSeriesConnection = Connect()
+        Dim id As String = "RQ" & Run
+        Dim u As New RVIUser(c, id, "Staff")
+        Assert.True(u.Create("pw"))
+        u.ChangeIndex("B", 2, "Received from vendor", "V2", True)
+        Assert.Equal("Received from vendor", Row(c, "SELECT nmixd2 FROM LIB.rvnetmpf WHERE nmuser = ? AND nmsys = 'B'", id)(0))
+        Dim r As OdbcDataReader = c.ExecuteSQL("SELECT rggrp FROM RVIINSPF JOIN RVWCMUPF ON rgusr = rvusr WHERE trim(rvusr) = '" & id & "'")
+        Assert.True(r.Read())
+        Assert.Equal("*STAFF", r.GetString(0).Trim())
+        r.Close()
+    End Sub
+
+    <Fact>
+    Public Sub RVIUserCreatedAgainAfterDelete()
+        Dim c As iSeriesConnection = Connect()
+        Dim u As New RVIUser(c, "RD" & Run, "Staff")
+        Assert.True(u.Create("pw"))
+        Assert.True(u.Delete())
+        Assert.True(u.Create("pw"))
+        Assert.True(u.Exists)
+    End Sub
+
+    <Fact>
     Public Sub RVIUserRefusesBadArguments()
         Dim c As iSeriesConnection = Connect()
         Assert.Throws(Of ArgumentException)(Function() New RVIUser(c, "ELEVENCHARS", "Staff"))

@@ -189,7 +189,7 @@ Public Class PluginiSeriesTests
         Dim db As String = RepositoryTests.NewDatabase()
         Dim repo As Session = New RepositorySession("127.0.0.1", "sa", "pw", db)
         Call New PluginiSeries().Synchronize(repo)
-        Host("UPDATE LIB.rvaarel1 SET aadesc = 'Main', aaix1 = 'Bill', aaix3 = '' WHERE aaaacd = 'M'")
+        Host("UPDATE LIB.rvaarel1 SET aadesc = 'Main', aaix1 = 'Bill', aaix2 = 'Second', aaix3 = '' WHERE aaaacd = 'M'")
         Host("DELETE FROM LIB.rvsysvpf WHERE rvvalu = 'V2'")
         Call New PluginiSeries().Synchronize(repo)
 
@@ -198,7 +198,7 @@ Public Class PluginiSeriesTests
                      Select(Function(x) $"{x.ID} {x.Description} {x.Active}").OrderBy(Function(x) x))
         Assert.Equal({"INV Invoices True", "MEMO Memos False"}, New XPCollection(Of DocumentType)(s).
                      Select(Function(x) $"{x.ID} {x.Description} {x.Active}").OrderBy(Function(x) x))
-        Assert.Equal({"M1 Bill", "M7 Seven", "N1 Customer"}, New XPCollection(Of Index)(s).Where(Function(x) "MN".Contains(x.System)).
+        Assert.Equal({"M1 Bill", "M2 Second", "M7 Seven", "N1 Customer"}, New XPCollection(Of Index)(s).Where(Function(x) "MN".Contains(x.System)).
                      Select(Function(x) $"{x.System}{x.Index} {x.Description}").OrderBy(Function(x) x))
         Assert.Equal({"M1V1"}, New XPCollection(Of IndexValue)(s).Where(Function(x) x.System = "M").Select(Function(x) $"{x.System}{x.Index}{x.Value}"))
         Dim u As User = New XPCollection(Of User)(s).Single(Function(x) x.ID = usr)

@@ -208,7 +208,7 @@ Public Class iSeriesConnection
                 sqlCommand.Connection = sqlConnection
             End If
 
-            sqlConnection.Open()
+            If Not sqlConnection.State = ConnectionState.Open Then sqlConnection.Open()
             Try
                 sqlCommand.ExecuteReader()
             Catch ex As Exception
@@ -309,21 +309,19 @@ Public Class iSeriesConnection
         If _ISeriesUseLibraryDefault AndAlso ISeriesLibrary.Trim() <> String.Empty Then
             '---Merge with a period
             SQL = SQL.Trim() & "  "
-            ' The pattern matches the first run of non-space characters after FROM, JOIN, INTO or
-            ' UPDATE plus one whitespace character. The empty lookahead alternative lets any
-            ' whitespace end the name, so the two trailing spaces added above are what allow a
-            ' table name at the very end of the statement to match.
-            objRegex = New System.Text.RegularExpressions.Regex("(?<=(from|join|into|update)\s)[^\s]*(?=\s(on|join|where|))", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-            ' Only the first match is read here, and Replace below writes this one qualified name
-            ' at every position the pattern matches.
-            strTable = objRegex.Match(SQL).ToString()
-            ' An existing qualifier is dropped so the default library replaces it, e.g.
-            ' "OLDLIB.ORDERS" becomes "ORDERS" and then "MYLIB.ORDERS".
-            If strTable.Contains(".") Then strTable = strTable.Substring(strTable.IndexOf(".") + 1).Trim()
-
-            strTable = ISeriesLibrary.Trim & "." & strTable.Trim()
-            ' Trim removes the padding spaces added before matching.
-            SQL = objRegex.Replace(SQL, strTable).Trim()
+            ' The pattern matches quoted text, which is left as it is, and each run of non-space
+            ' characters after FROM, JOIN, INTO or UPDATE plus one whitespace character. The empty
+            ' lookahead alternative lets any whitespace end the name, so the two trailing spaces added
+            ' above are what allow a table name at the very end of the statement to match.
+            objRegex = New System.Text.RegularExpressions.Regex("'[^']*'|(?<=(from|join|into|update)\s)[^\s]*(?=\s(on|join|where|))", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            ' Each matched name gets its own library-qualified name. An existing qualifier is dropped
+            ' so the default library replaces it, e.g. "OLDLIB.ORDERS" becomes "MYLIB.ORDERS".
+            SQL = objRegex.Replace(SQL, Function(m As System.Text.RegularExpressions.Match)
+                                            strTable = m.Value
+                                            If strTable.StartsWith("'") Then Return strTable
+                                            If strTable.Contains(".") Then strTable = strTable.Substring(strTable.IndexOf(".") + 1).Trim()
+                                            Return ISeriesLibrary.Trim & "." & strTable.Trim()
+                                        End Function).Trim()
         End If
 
         sqlCommand = New Odbc.OdbcCommand(SQL, sqlConnection)

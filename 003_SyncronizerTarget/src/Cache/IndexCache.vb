@@ -104,18 +104,19 @@ Public Class IndexCache
                         ' by index. Each system normally has up to 7 rows.
                         Dim objects As System.Collections.ICollection = Me.session.GetObjects(objInfo, oper, SortC, 99, False, True)
                         Dim intCount As Integer = 0
+                        Dim cached As New List(Of Integer)
 
                         ' The stored System value is trimmed before comparing, so padded values
                         ' still count.
                         For Each oData As Index In objects
                             If oData.System.Trim = .GetString(0).Trim Then
                                 intCount += 1
+                                cached.Add(oData.Index)
                             End If
                         Next
 
-                        ' If any cached row exists for the system, only the existing rows are
-                        ' updated. Index numbers missing from the cache are not created on this
-                        ' path.
+                        ' The cached rows of the system are updated; index numbers missing from
+                        ' the cache are created below.
                         If intCount > 0 Then
                             For Each oData As Index In objects
                                 If oData.System.Trim = .GetString(0).Trim Then
@@ -178,9 +179,10 @@ Public Class IndexCache
                                     oData.Save()
                                 End If
                             Next
-                        Else
-                            ' A system with no cached rows gets all seven index numbers built.
+                        End If
+                            ' Every index number with no cached row is built.
                             For intC As Integer = 1 To 7
+                                If cached.Contains(intC) Then Continue For
                                 ' Creating New Index
                                 Dim Idx As New Index(session)
                                 Idx.System = .GetString(0).Trim
@@ -250,7 +252,6 @@ Public Class IndexCache
                                     Idx.Save()
                                 End If
                             Next
-                        End If
                     End While
                     .Close()
                 End With
