@@ -106,9 +106,10 @@ Public Class Form1
                 util.SetProperty(a_entry, "adminPropertyPages", pVal)
                 a_entry.CommitChanges()
             Catch ex As Exception
-                ' The error is only kept in _LastException and is not passed to the caller.
+                ' The error is kept in _LastException; the entry is closed and the caller told.
                 _LastException = ex
-                adminentryfound = False
+                a_entry.Close()
+                Return False
             End Try
 
         End If

@@ -411,9 +411,9 @@ Public Class LanguageSupport
                 de.CommitChanges()
 
             Catch ex As Exception
-                ' A failed write leaves the guid marked absent, so the removal branch below cannot
-                ' run for this call.
-                bGuidExists = False
+                ' A failed write closes the entry and tells the caller.
+                de.Close()
+                Return False
             End Try
         End If
 
@@ -534,7 +534,9 @@ Public Class LanguageSupport
     End Sub
 
     Private Sub btnUninstallAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUninstallAll.Click
-        RemoveLanguage(codes(lstInstalledLanguages.SelectedValue), lstInstalledLanguages.SelectedValue)
+        If RemoveLanguage(codes(lstInstalledLanguages.SelectedValue), lstInstalledLanguages.SelectedValue) Then
+            lstInstalledLanguages.Items.Remove(lstInstalledLanguages.SelectedValue)
+        End If
     End Sub
 
     ''' <summary>

@@ -75,10 +75,11 @@ Public Class ConnectionPanelsTests
     Public Sub SqlPanelUseDefaultLeavesDatabaseNameEmpty()
         Dim p As New SQLConnection With {.DBServer = "sql1", .DBUseNTAuthentication = True}
         ShownInForm(p, Sub()
-                     ' Load lists "<Use Default>" first and selects it while no database is set.
-                     Assert.Equal("<Use Default>", p.DbDatabasename)
-                     Assert.True(p.ValidateInput())
+                     ' Load lists "<Use Default>" first and selects it while no database is set; it stands for "".
                      Assert.Equal("", p.DbDatabasename)
+                     Assert.True(p.ValidateInput())
+                     Assert.True(p.ValidateInput())
+                     Assert.Equal("<Use Default>", PartOf(Of ComboBox)(p, "txtDefaultDatabase").Text)
                  End Sub)
     End Sub
 
@@ -130,16 +131,26 @@ Public Class ConnectionPanelsTests
                  End Sub)
     End Sub
 
+    <Fact>
+    Public Sub ISeriesPanelLibraryEditMarksItModified()
+        Dim q As New iSeriesConnection
+        ShownInForm(q, Sub()
+                     PartOf(Of TextBox)(q, "txtdefaultlibrary").Paste("RVILIB")
+                     Assert.True(q.IsModified)
+                 End Sub)
+    End Sub
+
     ' Against the SQL Server stand-in (stubs/sqlserver, login syncadmin).
     <Fact>
     Public Sub SqlPanelTestsConnectionAndListsDatabases()
         Dim p As New SQLConnection With {.DBServer = "127.0.0.1," & Environment.GetEnvironmentVariable("SYNC_SQLSERVER_PORT"), .DBUserID = "syncadmin", .DBPassword = "Syncr0nizer!"}
         ShownInForm(p, Sub()
                      Assert.Equal({New String() {"SQL Connection-Test SQL Connection", "Connection Established"}}, TestButtonBoxes(p))
+                     Assert.Equal({New String() {"SQL Connection-Test SQL Connection", "Connection Established"}}, TestButtonBoxes(p))
                      Dim box As ComboBox = PartOf(Of ComboBox)(p, "txtDefaultDatabase")
                      box.Focus()
                      Assert.Equal({"<Use Default>", "master", "tempdb", "model", "msdb"}, box.Items.Cast(Of String)().Take(5))
-                     ' The first test took "<Use Default>" out of the box (the server's default): the user picks one.
+                     ' The user picks one.
                      box.SelectedIndex = 1
                      p.DBPassword = "wrong"
                      Dim failed As String()() = TestButtonBoxes(p)

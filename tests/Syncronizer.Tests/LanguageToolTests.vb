@@ -110,6 +110,21 @@ Public Class LanguageToolTests
     End Sub
 
     <Fact>
+    Public Sub AddWithoutWriteAccessReportsEachFailure()
+        OnOwnThread(Sub()
+            Dim before = Sheets.Select(Function(s) Pages(s, "407")).ToArray()
+            Dim f As Form1 = Tool()
+            f.txtUser.Text = "jdoe"
+            f.txtPassword.Text = "Jdoe-Pass1"
+            Dim messages = Answering("German (Standard)", AddressOf f.Button2.PerformClick)
+            Assert.Equal({"user", "group", "contact", "ou"}.Select(Function(s) "German (Standard) " & s & " tab not installed in current domain"), messages)
+            Assert.DoesNotContain("German (Standard)", f.ListBox1.Items.Cast(Of String))
+            Assert.Equal(before, Sheets.Select(Function(s) Pages(s, "407")).ToArray())
+            f.Close()
+        End Sub)
+    End Sub
+
+    <Fact>
     Public Sub RemoveTakesThePageOffTheFourSpecifiersAndTheList()
         OnOwnThread(Sub()
             Dim before = Sheets.Select(Function(s) Pages(s, "40C")).ToArray()

@@ -63,9 +63,16 @@ Public Class PluginHostTests
             Dim tab As Control = TabOf(host, "Language Support").Controls(0)
             Dim available As ListBox = PartOf(Of ListBox)(tab, "lstAvailableLanguages")
             Dim installed As ListBox = PartOf(Of ListBox)(tab, "lstInstalledLanguages")
+            Dim before = {PagesOf("407", "user-Display"), PagesOf("407", "group-Display")}
+            ' An account that may not write: the directory is unchanged and the language is not listed.
+            PartOf(Of Control)(tab, "txtAdminName").Text = "jdoe"
+            PartOf(Of Control)(tab, "txtAdminPassword").Text = "Jdoe-Pass1"
+            available.SelectedItem = "German (Germany)"
+            PartOf(Of Button)(tab, "btnInstallOne").PerformClick()
+            Assert.Equal(before, {PagesOf("407", "user-Display"), PagesOf("407", "group-Display")})
+            Assert.DoesNotContain("German (Germany)", installed.Items.Cast(Of String)())
             PartOf(Of Control)(tab, "txtAdminName").Text = "EXAMPLE\Administrator"
             PartOf(Of Control)(tab, "txtAdminPassword").Text = "Passw0rd!"
-            Dim before = {PagesOf("407", "user-Display"), PagesOf("407", "group-Display")}
             Dim click = Sub(list As ListBox, button As String)
                             list.SelectedItem = "German (Germany)"
                             PartOf(Of Button)(tab, button).PerformClick()
@@ -90,6 +97,7 @@ Public Class PluginHostTests
             added()
             click(installed, "btnUninstallAll") ' ">>" uninstalls the selected one
             removed()
+            Assert.DoesNotContain("German (Germany)", installed.Items.Cast(Of String)())
             ' Cancel closes the dialog.
             PartOf(Of Button)(host, "Cancel").PerformClick()
             Assert.False(host.Visible)

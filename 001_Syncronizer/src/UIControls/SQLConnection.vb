@@ -119,6 +119,8 @@ Public Class SQLConnection
     End Property
     Property DbDatabasename As String
         Get
+            ' The box keeps "<Use Default>" (any case), which gives "": the login's default database.
+            If txtDefaultDatabase.Text.ToUpper.Trim = ConstUseDataBaseDefaultText.ToUpper Then Return String.Empty
             Return txtDefaultDatabase.Text
         End Get
         Set(value As String)
@@ -199,16 +201,11 @@ Public Class SQLConnection
 
         If Not IsError Then
             ' The DB properties read and write these same editors, so these assignments change
-            ' nothing except the database name.
+            ' nothing.
             DBServer = txtServerName.Text
             DBPassword = txtUserPassword.Text
             DBUseNTAuthentication = ckUseNTAuthentication.Checked
             DBUserID = txtUserID.Text
-            If txtDefaultDatabase.Text.ToUpper.Equals(ConstUseDataBaseDefaultText.ToUpper) Then
-                DbDatabasename = String.Empty
-            Else
-                DbDatabasename = txtDefaultDatabase.Text
-            End If
             Return True
         End If
         Return False
@@ -259,12 +256,8 @@ Public Class SQLConnection
         _IsValid = False
         _IsTested = False
         If ValidateInput() Then
-            ' Both sides are uppercased and trimmed, so "<Use Default>" in any case or spacing
-            ' becomes empty and the server uses the login's default database.
-            If DbDatabasename.ToUpper.Trim = ConstUseDataBaseDefaultText.ToUpper.Trim Then
-                DbDatabasename = String.Empty
-            End If
-
+            ' DbDatabasename gives "" for "<Use Default>", so the server uses the login's default
+            ' database.
             If _CurrentSQLConnection Is Nothing Then
                 _CurrentSQLConnection = New Data.SQLConnection(DBServer, DbDatabasename, DBUseNTAuthentication, DBUserID, DBPassword, DBConnectionRetry)
             Else

@@ -230,7 +230,7 @@ Public Class iSeriesConnection : Inherits XtraUserControl
         End If
     End Function
 
-    Private Sub txtDefaultDatabase_Modified(sender As Object, e As EventArgs)
+    Private Sub txtDefaultDatabase_Modified(sender As Object, e As EventArgs) Handles txtdefaultlibrary.Modified
         Me.IsModified = True
     End Sub
 
