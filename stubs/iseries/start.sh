@@ -19,7 +19,7 @@ if alive "$DIR/pg/postmaster.pid" && alive "$DIR/front.pid"; then exit 0; fi
 bash "$HERE/stop.sh" >/dev/null 2>&1
 
 # Debian packages: PostgreSQL, psqlODBC, unixODBC.
-if [ ! -x $PGBIN/postgres ] || [ ! -f /usr/lib/x86_64-linux-gnu/odbc/psqlodbcw.so ] || ! command -v odbcinst >/dev/null; then
+if [ ! -x $PGBIN/postgres ] || ! dpkg -s odbc-postgresql >/dev/null 2>&1 || ! command -v odbcinst >/dev/null; then
   apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq postgresql-15 odbc-postgresql unixodbc >/dev/null \
     || die "apt-get install failed"
 fi

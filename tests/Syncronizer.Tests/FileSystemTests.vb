@@ -49,6 +49,18 @@ Public Class FileSystemTests
     End Sub
 
     <Fact>
+    Public Sub RelativeFolderIsBuiltUnderTheCurrentFolder()
+        Dim dir As String = NewFolder(), was As String = Directory.GetCurrentDirectory()
+        Directory.SetCurrentDirectory(dir)
+        Try
+            Assert.True(New FSFileSystem().FSConfirmFolderExist("relA/relB", True))
+        Finally
+            Directory.SetCurrentDirectory(was)
+        End Try
+        Assert.True(Directory.Exists(Path.Combine(dir, "relA", "relB")))
+    End Sub
+
+    <Fact>
     Public Sub GivesVolumeAndDateStamp()
         Dim dir As String = NewFolder()
         Dim fs As New FSFileSystem()

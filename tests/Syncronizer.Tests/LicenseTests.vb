@@ -68,6 +68,7 @@ Public Class LicenseTests
         Assert.Equal(license.License.EnumLicenseStatus.NotLicensed, lic.IsProductLicensed(license.License.EnumComponents.Tranzactor_TL2000, False))
         Assert.Equal(license.License.EnumLicenseStatus.NotLicensed, lic.IsProductLicensed(license.License.EnumComponents.Tranzactor_AS2, False))
         Assert.Equal({"Tranzactor TL2000 Plugins" & NotLicensedEvent, "Tranzactor AS2 Component" & NotLicensedEvent}, LogMessages().Skip(logged))
+        Assert.Equal({"Syncronizer", "Syncronizer"}, New EventLog("Application").Entries.Cast(Of EventLogEntry)().Skip(logged).Select(Function(e) e.Source))
         ' Interactive, it opens the activation dialog and verifies again once it is closed.
         Dim status As license.License.EnumLicenseStatus
         Modal(Of license.FrmLicenseActivationForm)(Function()

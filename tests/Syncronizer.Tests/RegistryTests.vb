@@ -35,6 +35,18 @@ Public Class RegistryTests
     End Sub
 
     <Fact>
+    Public Sub NewValueOfTheDefaultKindTakesItsKindFromTheValue()
+        Dim path As String = NewPath()
+        Dim reg As New WindowsRegistry()
+        reg.BuildRegistryPath(RegistryHive.LocalMachine, path).Close()
+        Assert.True(reg.SetRegistryValue(RegistryHive.LocalMachine, path, "Text", "plain text"))
+        Using k As RegistryKey = Registry.LocalMachine.OpenSubKey(path)
+            Assert.Equal(RegistryValueKind.String, k.GetValueKind("Text"))
+            Assert.Equal("plain text", k.GetValue("Text"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MultiStringUsesTheHiveItIsGiven()
         Dim path As String = NewPath()
         Dim reg As New WindowsRegistry With {.RegistryHive = RegistryHive.LocalMachine}

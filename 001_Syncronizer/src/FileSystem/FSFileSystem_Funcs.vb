@@ -161,7 +161,7 @@ Partial Public Class FSFileSystem
 
         ' what if it is an unqualified path
         If Not Path.IsPathRooted(FolderName) Then
-            workString = FSNormalizeFolderPath(Path.GetDirectoryName(Directory.GetCurrentDirectory) & "\" & workString)
+            workString = FSNormalizeFolderPath(Directory.GetCurrentDirectory & "\" & workString)
         End If
         ' The path is split on "\", and the drive segment such as "C:" seeds the builder rather
         ' than being created.

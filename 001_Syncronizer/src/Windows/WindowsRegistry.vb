@@ -428,7 +428,11 @@ Public Class WindowsRegistry
         If RegistryValueType = Microsoft.Win32.RegistryValueKind.Unknown And IsNumeric(RegistryValue) Then RegistryValueType = RegistryValueKind.DWord
 
         Try
-            regKey.SetValue(RegistryKey, RegistryValue, RegistryValueType)
+            If RegistryValueType = Microsoft.Win32.RegistryValueKind.Unknown Then
+                regKey.SetValue(RegistryKey, RegistryValue)
+            Else
+                regKey.SetValue(RegistryKey, RegistryValue, RegistryValueType)
+            End If
         Catch ex As Exception
             _LastException = ex
             Try

@@ -315,7 +315,7 @@ Public Class License
     End Function
 
     Shared Sub WriteEvent(ByVal LogLine As String)
-        Call WriteEvent(Reflection.Assembly.GetExecutingAssembly.GetType.AssemblyQualifiedName, LogLine)
+        Call WriteEvent(Reflection.Assembly.GetExecutingAssembly.GetName.Name, LogLine)
     End Sub
 
     Shared Sub WriteEvent(ByVal CallerName As String, _
