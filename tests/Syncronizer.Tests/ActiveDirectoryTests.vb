@@ -40,6 +40,8 @@ Public Class ActiveDirectoryTests
         Assert.Equal("CN=jdoe," & Users, utils.GetProperty(jdoe, "distinguishedName"))
         Assert.Equal("CN=jdoe", utils.GetUser(New Guid(jdoe.NativeGuid)).Name)
         Assert.Equal("CN=jdoe", utils.GetUserBySid(CType(jdoe.Properties("objectSid").Value, Byte())).Name)
+        Assert.Equal("1104", utils.GetUserRID(jdoe))
+        Assert.Equal("1110", utils.GetGroupRID(New DirectoryEntry("LDAP://CN=Sales," & Users)))
         Assert.Equal("jdoe@example.com", utils.GetUPNbyGuid(jdoe.NativeGuid))
         Assert.Equal("jdoe@example.com", utils.GetUPNbyAccount("jdoe"))
         Assert.Null(utils.GetUser("nobody"))
@@ -123,7 +125,7 @@ Public Class ActiveDirectoryTests
         Assert.Equal("Ann", utils.GetProperty(utils.GetUser(second), "givenName"))
         Assert.Contains("CN=Domain Users," & Users, utils.GetUserGroups(utils.GetUser(second)))
         utils.DisableAccount(second)
-        Assert.Equal(ActiveDirectoryUtilities.LoginResult.LOGIN_USER_ACCOUNT_INACTIVE, utils.Login(second, "New-Pass2"))
+        Assert.Equal(ActiveDirectoryUtilities.LoginResult.LOGIN_USER_DOESNT_EXIST, utils.Login(second, "New-Pass2"))
         utils.UpdateUserADAccount(second, "Imaging", "Clerk", "4711")
         Dim updated As DirectoryEntry = utils.GetUser(second)
         Assert.Equal({"Imaging", "Clerk", "4711"}, {"department", "title", "telephoneNumber"}.Select(Function(p) utils.GetProperty(updated, p)))
@@ -135,13 +137,15 @@ Public Class ActiveDirectoryTests
         Assert.Equal(ActiveDirectoryUtilities.LoginResult.LOGIN_OK, utils.Login("jdoe", "Jdoe-Pass1"))
         Assert.Equal(ActiveDirectoryUtilities.LoginResult.LOGIN_USER_DOESNT_EXIST, utils.Login("jdoe", "wrong"))
         Assert.Equal(ActiveDirectoryUtilities.LoginResult.LOGIN_USER_DOESNT_EXIST, utils.Login("nobody", "Jdoe-Pass1"))
-        Assert.Equal(ActiveDirectoryUtilities.LoginResult.LOGIN_USER_ACCOUNT_INACTIVE, utils.Login("bjones", "Bjones-Pass1"))
+        ' A disabled account does not bind, as with a wrong password.
+        Assert.Equal(ActiveDirectoryUtilities.LoginResult.LOGIN_USER_DOESNT_EXIST, utils.Login("bjones", "Bjones-Pass1"))
         Assert.True(utils.IsUserValid("jdoe", "Jdoe-Pass1"))
         Assert.False(utils.IsUserValid("jdoe", ""))
         Assert.True(utils.IsValidADLogin("EXAMPLE\jdoe", "John", "Doe"))
         Assert.False(utils.IsValidADLogin("EXAMPLE\jdoe", "John", "Smith"))
         Assert.True(utils.AuthenticateUser("LDAP://" & Users, "jdoe@example.com", "Jdoe-Pass1"))
         Assert.Throws(Of COMException)(Function() utils.AuthenticateUser("LDAP://" & Users, "jdoe@example.com", "wrong"))
+        Assert.Throws(Of COMException)(Function() utils.AuthenticateUser("LDAP://" & Users, "bjones@example.com", "Bjones-Pass1"))
     End Sub
 
     <Fact>
@@ -208,10 +212,12 @@ Public Class ActiveDirectoryTests
         Assert.Equal(Domain, utils.GetLDAPDomain(path))
         Assert.Equal("CN=mlee,OU=Sales," & Domain, utils.ParseLDAPObjectContextForDN(path))
         Assert.Equal("jdoe", utils.ExtractUserName("EXAMPLE\jdoe"))
-        utils.ADServer = "dc01.example.com"
+        ' ADServer unset (nothing sets it): the DN given is read; the domain's only when none is given.
         Assert.Equal("OU=Sales," & Domain, utils.GetLDAPOU("CN=mlee,OU=Sales," & Domain))
-        Assert.Equal("OU=Sales," & Domain, utils.GetObjectOU(path))
+        Assert.Equal("OU=Sub,OU=Top," & Domain, utils.GetObjectOU("CN=x,OU=Sub,OU=Top," & Domain))
+        Assert.Equal(Domain, utils.GetObjectOU(Nothing))
         Assert.Equal(#1/2/2024#, CDate(utils.ADDateToDate(#1/2/2024#.ToFileTimeUtc())))
+        Assert.Equal(#7/15/2023#, CDate(utils.ADDateToDate(New Date(2023, 7, 15, 18, 45, 0, DateTimeKind.Utc).ToFileTimeUtc())))
     End Sub
 
 End Class

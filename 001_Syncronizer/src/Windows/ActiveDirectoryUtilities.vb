@@ -368,16 +368,20 @@ Public Class ActiveDirectoryUtilities
         Return de
     End Function
 
+    ''' <summary>
+    ''' The relative identifier: the last sub-authority of objectSid, a little-endian 32-bit unsigned number.
+    ''' </summary>
     Public Function GetUserRID(ByVal UserDirectoryEntry As DirectoryEntry) As String
-        Return "0000"
+        Dim sid() As Byte = UserDirectoryEntry.Properties("objectSid").Value
+        Return BitConverter.ToUInt32(sid, sid.Length - 4).ToString
     End Function
 
     Public Function GetGroupRID(ByVal UserDirectoryEntry As DirectoryEntry) As String
-        Return "0000"
+        Return GetUserRID(UserDirectoryEntry)
     End Function
 
     Public Function GetContactRID(ByVal UserDirectoryEntry As DirectoryEntry) As String
-        Return "0000"
+        Return GetUserRID(UserDirectoryEntry)
     End Function
 
     Public Function ExtractUserName(ByVal path As String) As String
@@ -1314,7 +1318,7 @@ Public Class ActiveDirectoryUtilities
     Public Function GetLDAPOU(Optional ByVal ADContextDN As String = Nothing) As String
         Dim sb As New System.Text.StringBuilder
         If ADContextDN Is Nothing Then ADContextDN = ADServer
-        If ADServer Is Nothing Then ADContextDN = GetCurrentDomainDN()
+        If ADContextDN Is Nothing Then ADContextDN = GetCurrentDomainDN()
         If ADContextDN.ToUpper.Trim.ToString.Contains("LDAP://") Then
             ADContextDN = ADContextDN.Substring(ADContextDN.ToUpper.IndexOf("DC="))
         End If
@@ -1333,7 +1337,7 @@ Public Class ActiveDirectoryUtilities
     Public Function GetObjectOU(ByVal ADCN As String) As String
         Dim sb As New System.Text.StringBuilder
         If ADCN Is Nothing Then ADCN = ADServer
-        If ADServer Is Nothing Then ADCN = GetCurrentDomainDN()
+        If ADCN Is Nothing Then ADCN = GetCurrentDomainDN()
         If ADCN.ToUpper.Trim.ToString.Contains("LDAP://") Then
             ADCN = ADCN.Substring(ADCN.ToUpper.IndexOf("OU="))
         End If
@@ -1440,8 +1444,8 @@ Public Class ActiveDirectoryUtilities
 
     Public Function ADDateToDate(ByVal InputDate As Long) As String
         Dim _timeSince1601 As Long
-        _timeSince1601 = InputDate / 600000000
-        _timeSince1601 = _timeSince1601 / 1440
+        _timeSince1601 = InputDate \ 600000000
+        _timeSince1601 = _timeSince1601 \ 1440
         Return CDate("#1/1/1601#").AddDays(_timeSince1601)
     End Function
 

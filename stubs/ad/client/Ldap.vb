@@ -47,6 +47,11 @@ Namespace System.DirectoryServices
                         Throw New LdapException("Invalid Credentials", LdapException.INVALID_CREDENTIALS, Nothing)
                     End If
                     c.Bind(LdapConnection.Ldap_V3, dn, password)
+                    ' A domain controller refuses the bind of a disabled account (userAccountControl bit 2).
+                    Dim uac As LdapAttribute = c.Read(dn, New String() {"userAccountControl"}).getAttribute("userAccountControl")
+                    If uac IsNot Nothing AndAlso (Long.Parse(uac.StringValue) And 2) <> 0 Then
+                        Throw New LdapException("Invalid Credentials", LdapException.INVALID_CREDENTIALS, Nothing)
+                    End If
                 End If
             Catch ex As LdapException
                 If c.Connected Then c.Disconnect()
