@@ -498,14 +498,10 @@ Public Class RVIUser
             Sql = "DELETE FROM RVNETMPF WHERE trim(NMSYS)='" + SqlText(system.Trim) + "' AND trim(NMUSER)='" + SqlText(Id.ToUpper.ToString) + "'"
             Reader = iSeries.ExecuteSQL(Sql)
 
-            ' The result follows the RVNETMPF delete alone. If access was removed but there was no
-            ' RVNETMPF row, the method still returns False.
-            If Reader.RecordsAffected > 0 Then
-                Reader.Close()
-                Reader = Nothing
-                GC.Collect()
-                Return True
-            End If
+            Reader.Close()
+            Reader = Nothing
+            GC.Collect()
+            Return True
         End If
 
         Reader.Close()
@@ -772,20 +768,11 @@ Public Class RVIUser
             Return False
         End If
 
-        ' The result reports whether the RVWSECPF row existed before the call. If it was inserted
-        ' above, every write can succeed and the method still returns False.
         If Not Reader Is Nothing Then
-            If userHasEntry Then
-                Reader.Close()
-                Reader = Nothing
-                GC.Collect()
-                Return True
-            Else
-                Reader.Close()
-                Reader = Nothing
-                GC.Collect()
-                Return False
-            End If
+            Reader.Close()
+            Reader = Nothing
+            GC.Collect()
+            Return True
         End If
 
         Return False

@@ -185,7 +185,7 @@ Public Class ISeriesTests
         Assert.True(u.HasSystemAccess("A"))
 
         ' Index 2 with a value, hidden: the value row, the label and flags, and the flag strings.
-        u.ChangeIndex("A", 2, "Invoice", "INV-1", False)
+        Assert.True(u.ChangeIndex("A", 2, "Invoice", "INV-1", False))
         Assert.Equal({"A", "02", "INV-1", id, "I"}, Row(c, "SELECT * FROM LIB.rvdsec3f WHERE ""ILUSR#"" = ?", id))
         Assert.Equal({"Invoice", "N", "Y"}, Row(c, "SELECT nmixd2, nmixv2, nmixc2 FROM LIB.rvnetmpf WHERE nmuser = ? AND nmsys = 'A'", id))
         Assert.Equal({".Y.....", ".Y.....", ".Y....."}, Row(c, "SELECT replace(rpad(wsview, 7), ' ', '.'), replace(rpad(wscons, 7), ' ', '.'), replace(rpad(wsprot, 7), ' ', '.') FROM LIB.rvwsecpf WHERE wsuser = ?", id))
@@ -198,6 +198,10 @@ Public Class ISeriesTests
         Assert.True(u.RemoveSystemAccess("A"))
         Assert.False(u.HasSystemAccess("A"))
         Assert.Null(Row(c, "SELECT 1 FROM LIB.rvnetmpf WHERE nmuser = ?", id))
+        ' Access to a system whose indexes were never changed: no RVNETMPF row to delete.
+        Assert.True(u.AddSystemAccess("B"))
+        Assert.True(u.RemoveSystemAccess("B"))
+        Assert.False(u.HasSystemAccess("B"))
         Assert.True(u.Delete())
         Assert.False(u.Exists)
     End Sub

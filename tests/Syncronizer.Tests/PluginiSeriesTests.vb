@@ -203,6 +203,7 @@ Public Class PluginiSeriesTests
         Assert.Equal({"M1V1"}, New XPCollection(Of IndexValue)(s).Where(Function(x) x.System = "M").Select(Function(x) $"{x.System}{x.Index}{x.Value}"))
         Dim u As User = New XPCollection(Of User)(s).Single(Function(x) x.ID = usr)
         Assert.True(u.Imaging)
+        Assert.Equal("hostpw", Encryptor.Decrypt(u.Password, usr))
         Assert.Equal({"M True", "N False"}, u.Permissions.Cast(Of ImageSystemPermission).
                      Select(Function(p) $"{p.System.ID} {p.Index1Visible}").OrderBy(Function(x) x))
     End Sub

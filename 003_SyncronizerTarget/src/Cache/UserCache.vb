@@ -55,9 +55,9 @@ Public Class UserCache
                         r.TraceWrite("Processing existing user " & oData.ID)
 
                         Dim oEncrypt As New Cryptography.Encryptor()
-                        ' The password is set only when the stored one is an empty string. A
-                        ' Nothing or non-empty password is left unchanged.
-                        If oData.Password IsNot Nothing AndAlso oData.Password = String.Empty Then
+                        ' An existing password is kept. Only a missing or empty one is taken
+                        ' from the host.
+                        If oData.Password Is Nothing OrElse oData.Password = String.Empty Then
                             oData.Password = oEncrypt.Encrypt(.GetString(1).Trim, oData.ID)
                         End If
 
