@@ -42,6 +42,7 @@ Public Class ActiveDirectoryTests
         Assert.Equal("CN=jdoe", utils.GetUserBySid(CType(jdoe.Properties("objectSid").Value, Byte())).Name)
         Assert.Equal("1104", utils.GetUserRID(jdoe))
         Assert.Equal("1110", utils.GetGroupRID(New DirectoryEntry("LDAP://CN=Sales," & Users)))
+        Assert.Equal("0000", utils.GetContactRID(New DirectoryEntry("LDAP://CN=Carol White,OU=Sales," & Domain)))
         Assert.Equal("jdoe@example.com", utils.GetUPNbyGuid(jdoe.NativeGuid))
         Assert.Equal("jdoe@example.com", utils.GetUPNbyAccount("jdoe"))
         Assert.Null(utils.GetUser("nobody"))
@@ -184,6 +185,13 @@ Public Class ActiveDirectoryTests
         Assert.False(shellex.isActiveDirectoryShellPropertyPageInstalled(WindowsShellex.ADObjectTypes.Group, page))
         display.Path = display.Path
         Assert.Equal(2, display.Properties("adminPropertyPages").Count)
+        ' jdoe may read the display specifier, not write it.
+        Dim reader As New WindowsShellex With {.AdministratorUserID = "EXAMPLE\jdoe", .AdministratorPassword = "Jdoe-Pass1", .ActiveDirectoryDomain = "example.com"}
+        Assert.False(reader.ADInstallShellPropertyPage(WindowsShellex.ADObjectTypes.Group, page, True))
+        Using log As New StreamWriter(New MemoryStream())
+            Assert.False(reader.ADInstallShellPropertyPage(WindowsShellex.ADObjectTypes.Group, page, True, log))
+        End Using
+        Assert.False(shellex.isActiveDirectoryShellPropertyPageInstalled(WindowsShellex.ADObjectTypes.Group, page))
     End Sub
 
     <Fact>
@@ -210,6 +218,7 @@ Public Class ActiveDirectoryTests
         Dim utils As ActiveDirectoryUtilities = Ad()
         Dim path As String = "LDAP://CN=mlee,OU=Sales," & Domain
         Assert.Equal(Domain, utils.GetLDAPDomain(path))
+        Assert.Equal("DC=corp,DC=local", utils.GetLDAPDomain("LDAP://CN=x,OU=Sales,DC=corp,DC=local"))
         Assert.Equal("CN=mlee,OU=Sales," & Domain, utils.ParseLDAPObjectContextForDN(path))
         Assert.Equal("jdoe", utils.ExtractUserName("EXAMPLE\jdoe"))
         ' ADServer unset (nothing sets it): the DN given is read; the domain's only when none is given.

@@ -69,6 +69,8 @@ Public Class ConnectionPanelsTests
         p.DbDatabasename = "Sync"
         Assert.True(p.ValidateInput())
         Assert.Equal("Sync", p.DbDatabasename)
+        Assert.True(p.LoadConfiguration("sql2", "Other", False, "sa", "pw", 2))
+        Assert.Equal({"sql2", "Other", "sa"}, {p.DBServer, p.DbDatabasename, p.DBUserID})
     End Sub
 
     <Fact>

@@ -120,6 +120,7 @@ Public Class SQLConnectionTests
         cn.Close()
         cn = shellex.GetActiveDirectorySQLConnection(True)
         Assert.Equal(ConnectionState.Open, cn.State)
+        Assert.DoesNotContain("Pooling=False", cn.ConnectionString)
         Assert.EndsWith("Pooling=True;", shellex.SQLConnectionString)
         cn.Close()
         Assert.True(shellex.SetActiveDirectorySQLConnectionData("127.0.0.1", l(0), l(1) & "-wrong", "master"))

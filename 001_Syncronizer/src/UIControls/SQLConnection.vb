@@ -145,8 +145,7 @@ Public Class SQLConnection
 
 #Region "Methods"
     ''' <summary>
-    ''' This function has no Return, so it always yields False. It clears _IsModified but leaves
-    ''' _IsTested and the last result as they were.
+    ''' Returns True. It clears _IsModified but leaves _IsTested and the last result as they were.
     ''' </summary>
     Function LoadConfiguration(DBServer As String, ByVal DBName As String, ByVal DBUseDefaultCredentials As Boolean, _
                                ByVal DBuserID As String, ByVal DBPassword As String, ByVal DbConnectionRetry As Int32) As Boolean
@@ -157,6 +156,7 @@ Public Class SQLConnection
         ckUseNTAuthentication.Checked = DBUseDefaultCredentials
         Me.DBConnectionRetry = DbConnectionRetry
         _IsModified = False
+        Return True
     End Function
 
     ''' <summary>

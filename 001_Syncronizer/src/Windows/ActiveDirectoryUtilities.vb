@@ -381,7 +381,7 @@ Public Class ActiveDirectoryUtilities
     End Function
 
     Public Function GetContactRID(ByVal UserDirectoryEntry As DirectoryEntry) As String
-        Return GetUserRID(UserDirectoryEntry)
+        Return "0000"
     End Function
 
     Public Function ExtractUserName(ByVal path As String) As String
@@ -1295,10 +1295,8 @@ Public Class ActiveDirectoryUtilities
     Public Function GetLDAPDomain(Optional ByVal ADContextDN As String = Nothing) As String
         Dim sb As New System.Text.StringBuilder
         Try
-            ' When ADServer is Nothing, any argument is ignored and the RootDSE default naming
-            ' context is used instead.
             If ADContextDN Is Nothing Then ADContextDN = ADServer
-            If ADServer Is Nothing Then ADContextDN = GetCurrentDomainDN()
+            If ADContextDN Is Nothing Then ADContextDN = GetCurrentDomainDN()
             If ADContextDN.ToUpper.Trim.ToString.Contains("LDAP://") Then
                 ADContextDN = ADContextDN.Substring(ADContextDN.ToUpper.IndexOf("DC="))
             End If

@@ -534,12 +534,9 @@ Public Class WindowsShellex
         Dim sql As New Syncronizer.Data.SQLConnection
         Dim cnConnection As System.Data.SqlClient.SqlConnection
 
-        cnConnection = sql.Connect(SQLServer, SQLUserID, SQLPassword, SQLDBName, False, False)
+        cnConnection = sql.Connect(SQLServer, SQLUserID, SQLPassword, SQLDBName, False, UsePooling)
 
         _LastException = sql.LastException
-        ' UsePooling only changes the text kept in SQLConnectionString by appending
-        ' "Pooling=True;" or "Pooling=False;". The connection returned was created by Connect
-        ' before that text was added.
         _SQLConnectionString = sql.ConnectionString & String.Format("Pooling={0};", UsePooling.ToString)
         Return cnConnection
     End Function
@@ -660,10 +657,10 @@ Public Class WindowsShellex
                 ADutilities.SetProperty(ADConfigDirectoryEntry, "adminPropertyPages", prpValues)
                 ADConfigDirectoryEntry.CommitChanges()
             Catch ex As Exception
+                ' A failed write closes the entry and tells the caller; the cause is in _LastException.
                 _LastException = ex
-                ' A failed commit leaves the return value True, so the cause is available only in
-                ' _LastException.
-                blnPropertySheetAdded = False
+                ADConfigDirectoryEntry.Close()
+                Return False
             End Try
         End If
 
@@ -783,7 +780,8 @@ Public Class WindowsShellex
                 ADConfigDirectoryEntry.CommitChanges()
             Catch ex As Exception
                 _LastException = ex
-                blnPropertySheetAdded = False
+                ADConfigDirectoryEntry.Close()
+                Return False
             End Try
         End If
 
