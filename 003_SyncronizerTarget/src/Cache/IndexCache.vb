@@ -180,78 +180,78 @@ Public Class IndexCache
                                 End If
                             Next
                         End If
-                            ' Every index number with no cached row is built.
-                            For intC As Integer = 1 To 7
-                                If cached.Contains(intC) Then Continue For
-                                ' Creating New Index
-                                Dim Idx As New Index(session)
-                                Idx.System = .GetString(0).Trim
-                                Idx.Index = intC
+                        ' Every index number with no cached row is built.
+                        For intC As Integer = 1 To 7
+                            If cached.Contains(intC) Then Continue For
+                            ' Creating New Index
+                            Dim Idx As New Index(session)
+                            Idx.System = .GetString(0).Trim
+                            Idx.Index = intC
 
-                                Select Case intC
-                                    Case 1
-                                        If .GetString(1) IsNot Nothing Then
-                                            ' This test is on the untrimmed value. A value of only
-                                            ' spaces becomes an empty description and is not saved
-                                            ' below.
-                                            If .GetString(1) <> String.Empty Then
-                                                Idx.Description = .GetString(1).Trim
-                                            End If
+                            Select Case intC
+                                Case 1
+                                    If .GetString(1) IsNot Nothing Then
+                                        ' This test is on the untrimmed value. A value of only
+                                        ' spaces becomes an empty description and is not saved
+                                        ' below.
+                                        If .GetString(1) <> String.Empty Then
+                                            Idx.Description = .GetString(1).Trim
                                         End If
-                                    Case 2
-                                        If .GetString(3) IsNot Nothing Then
-                                            If .GetString(3) <> String.Empty Then
-                                                Idx.Description = .GetString(3).Trim
-                                            End If
+                                    End If
+                                Case 2
+                                    If .GetString(3) IsNot Nothing Then
+                                        If .GetString(3) <> String.Empty Then
+                                            Idx.Description = .GetString(3).Trim
                                         End If
-                                    Case 3
-                                        If .GetString(4) IsNot Nothing Then
-                                            If .GetString(4) <> String.Empty Then
-                                                Idx.Description = .GetString(4).Trim
-                                            End If
+                                    End If
+                                Case 3
+                                    If .GetString(4) IsNot Nothing Then
+                                        If .GetString(4) <> String.Empty Then
+                                            Idx.Description = .GetString(4).Trim
                                         End If
-                                    Case 4
-                                        If .GetString(5) IsNot Nothing Then
-                                            If .GetString(5) <> String.Empty Then
-                                                Idx.Description = .GetString(5).Trim
-                                            End If
+                                    End If
+                                Case 4
+                                    If .GetString(5) IsNot Nothing Then
+                                        If .GetString(5) <> String.Empty Then
+                                            Idx.Description = .GetString(5).Trim
                                         End If
-                                    Case 5
-                                        If .GetString(6) IsNot Nothing Then
-                                            If .GetString(6) <> String.Empty Then
-                                                Idx.Description = .GetString(6).Trim
-                                            End If
+                                    End If
+                                Case 5
+                                    If .GetString(6) IsNot Nothing Then
+                                        If .GetString(6) <> String.Empty Then
+                                            Idx.Description = .GetString(6).Trim
                                         End If
-                                    Case 6
-                                        If .GetString(7) IsNot Nothing Then
-                                            If .GetString(7) <> String.Empty Then
-                                                Idx.Description = .GetString(7).Trim
-                                            End If
+                                    End If
+                                Case 6
+                                    If .GetString(7) IsNot Nothing Then
+                                        If .GetString(7) <> String.Empty Then
+                                            Idx.Description = .GetString(7).Trim
                                         End If
-                                    Case 7
-                                        If .GetString(8) IsNot Nothing Then
-                                            If .GetString(8) <> String.Empty Then
-                                                Idx.Description = .GetString(8).Trim
-                                            End If
+                                    End If
+                                Case 7
+                                    If .GetString(8) IsNot Nothing Then
+                                        If .GetString(8) <> String.Empty Then
+                                            Idx.Description = .GetString(8).Trim
                                         End If
-                                End Select
+                                    End If
+                            End Select
 
-                                If .GetString(9).Trim <> String.Empty Then
-                                    cinfo.Active += 1
-                                Else
-                                    cinfo.Inactive += 1
-                                End If
+                            If .GetString(9).Trim <> String.Empty Then
+                                cinfo.Active += 1
+                            Else
+                                cinfo.Inactive += 1
+                            End If
 
-                                ' Created counts every index number considered, including those
-                                ' not saved below. The same applies to Active and Inactive.
-                                cinfo.Created += 1
+                            ' Created counts every index number considered, including those
+                            ' not saved below. The same applies to Active and Inactive.
+                            cinfo.Created += 1
 
-                                ' Only indexes with a description are stored. Blank ones are
-                                ' dropped without being saved.
-                                If Idx.Description IsNot Nothing AndAlso Idx.Description.Trim <> String.Empty Then
-                                    Idx.Save()
-                                End If
-                            Next
+                            ' Only indexes with a description are stored. Blank ones are
+                            ' dropped without being saved.
+                            If Idx.Description IsNot Nothing AndAlso Idx.Description.Trim <> String.Empty Then
+                                Idx.Save()
+                            End If
+                        Next
                     End While
                     .Close()
                 End With
