@@ -251,13 +251,18 @@ Namespace System.DirectoryServices
 
     End Class
 
-    ' Novell's shutdown of a connection races its own reader thread, which ends as the server closes the
-    ' connection after the unbind (NullReferenceException; on the finalizer thread it ends the process). The
-    ' connection is closed by then, so the error is dropped, whether Close or the collector closes it.
+    ' Novell's shutdown of a connection (Disconnect, the collector's finalizer) aborts the connection's reader
+    ' thread while it is still reading, which under Mono 6.8 now and then ends the whole process. So before
+    ' Novell's shutdown this class shuts the socket down beneath the reader and waits for the reader to end
+    ' through its own end-of-stream path; Novell's shutdown then finds no reader to abort. A
+    ' NullReferenceException from Novell's shutdown is dropped: the connection is closed by then.
     Friend Class QuietLdapConnection
         Inherits LdapConnection
 
+        Private Const Hidden As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+
         Public Overrides Sub Disconnect()
+            EndReader()
             Try
                 MyBase.Disconnect()
             Catch ex As NullReferenceException
@@ -265,10 +270,26 @@ Namespace System.DirectoryServices
         End Sub
 
         Protected Overrides Sub Finalize()
+            EndReader()
             Try
                 MyBase.Finalize()
             Catch ex As NullReferenceException
             End Try
+        End Sub
+
+        Private Sub EndReader()
+            Dim conn As Object = GetType(LdapConnection).GetField("conn", Hidden).GetValue(Me)
+            If conn Is Nothing Then Return
+            Dim reader As Threading.Thread = DirectCast(conn.GetType().GetField("reader", Hidden).GetValue(conn), Threading.Thread)
+            Dim client As Net.Sockets.TcpClient = DirectCast(conn.GetType().GetField("socket", Hidden).GetValue(conn), Net.Sockets.TcpClient)
+            Dim socket As Net.Sockets.Socket = If(client Is Nothing, Nothing, client.Client)
+            If reader Is Nothing OrElse socket Is Nothing Then Return
+            Try
+                socket.Shutdown(Net.Sockets.SocketShutdown.Both)
+            Catch ex As Net.Sockets.SocketException
+            Catch ex As ObjectDisposedException
+            End Try
+            reader.Join(10000)
         End Sub
 
     End Class
