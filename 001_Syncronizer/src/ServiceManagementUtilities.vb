@@ -277,16 +277,16 @@ Public Class ServiceManagementUtilities
             Try
                 Dim savedstates As New Hashtable()
                 ServiceInstall.Uninstall(savedstates)
-                ServiceProcessInstall.Commit(savedstates)
-                ServiceInstall.Commit(savedstates)
             Catch ex As Exception
-                ' Any uninstall failure falls back to deleting the service's registry key
-                ' directly and still returns True.
+                ' Only a service the manager does not know falls back to deleting a leftover
+                ' registry key, and counts as success; any other failure reaches the caller.
+                If Not ex.Message.ToString.ToUpper.Contains("SPECIFIED SERVICE DOES NOT EXIST") Then Throw ex
                 Dim reg As New WindowsRegistry()
                 reg.DeleteKey(Microsoft.Win32.RegistryHive.LocalMachine, _
                               "SYSTEM\CurrentControlSet\Services\" & Servicename)
                 Return True
             End Try
+            Return True
         End Function
 
         ''Calling Win32 API 
@@ -350,7 +350,7 @@ Public Class ServiceManagementUtilities
                   Nothing, Nothing, SC_MANAGER_CREATE_SERVICE)
                 ' A zero handle means the service control manager could not be opened with
                 ' create rights.
-                If schSCManager.ToInt32 <> 0 Then
+                If schSCManager <> IntPtr.Zero Then
 
                     'install the service into SCM by calling CreateService
                     Dim schService As IntPtr = CreateService(schSCManager, _
@@ -360,7 +360,7 @@ Public Class ServiceManagementUtilities
                       Nothing, 0, Nothing, Nothing, Nothing)
 
                     ' if error, cleanup and return
-                    If schService.ToInt32 = 0 Then
+                    If schService = IntPtr.Zero Then
                         CloseServiceHandle(schSCManager)
                         Return False
                     End If
@@ -372,6 +372,8 @@ Public Class ServiceManagementUtilities
                         If retVal = 0 Then
                             ' A start failure returns False even though the service has
                             ' already been created.
+                            CloseServiceHandle(schSCManager)
+                            CloseServiceHandle(schService)
                             Return False
                         End If
                         CloseServiceHandle(schSCManager)
@@ -405,11 +407,11 @@ Public Class ServiceManagementUtilities
             Dim GENERIC_WRITE As Integer = &H40000000
             Dim schSCManager As IntPtr = OpenSCManager(Nothing, Nothing, _
               GENERIC_WRITE)
-            If schSCManager.ToInt32 <> 0 Then
+            If schSCManager <> IntPtr.Zero Then
                 Dim DELETE As Integer = &H10000
                 Dim schService As IntPtr = OpenService(schSCManager, _
                   svcName, DELETE)
-                If schService.ToInt32 <> 0 Then
+                If schService <> IntPtr.Zero Then
                     Dim retVal As Integer = DeleteService(schService)
                     ' A nonzero result means the service is marked for deletion; it is removed
                     ' once it has stopped and all its handles are closed.
@@ -425,6 +427,7 @@ Public Class ServiceManagementUtilities
                 Else
                     ' Returns False when the service does not exist or cannot be opened for
                     ' deletion.
+                    CloseServiceHandle(schSCManager)
                     Return False
                 End If
             Else

@@ -164,6 +164,11 @@ Public Class ActiveDirectoryTests
         Assert.Equal(title, utils.GetProperty(found, "title"))
         utils.SetProperty(mlee, "title", CType(Nothing, String))
         Assert.Equal(title, utils.GetProperty(mlee, "title"))
+        ' A collection copied to an attribute the entry lacks gives its values, not itself.
+        mlee.Properties("department").Value = Nothing
+        utils.SetProperty(mlee, "department", mlee.Properties("title"))
+        mlee.CommitChanges()
+        Assert.Equal(title, utils.GetProperty(search.FindOne(), "department"))
     End Sub
 
     Private Shared Function NewShellex() As WindowsShellex
@@ -220,6 +225,7 @@ Public Class ActiveDirectoryTests
         Assert.Equal(Domain, utils.GetLDAPDomain(path))
         Assert.Equal("DC=corp,DC=local", utils.GetLDAPDomain("LDAP://CN=x,OU=Sales,DC=corp,DC=local"))
         Assert.Equal("CN=mlee,OU=Sales," & Domain, utils.ParseLDAPObjectContextForDN(path))
+        Assert.Equal("OU=Sales," & Domain, utils.ParseLDAPObjectContextForDN("LDAP://OU=Sales," & Domain))
         Assert.Equal("jdoe", utils.ExtractUserName("EXAMPLE\jdoe"))
         ' ADServer unset (nothing sets it): the DN given is read; the domain's only when none is given.
         Assert.Equal("OU=Sales," & Domain, utils.GetLDAPOU("CN=mlee,OU=Sales," & Domain))

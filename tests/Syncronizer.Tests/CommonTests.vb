@@ -34,7 +34,7 @@ Public Class CommonTests
     Public Sub WeekNumbersAndFirstWeekdayOfMonth()
         Dim d As New DateTimeUtilites()
         Assert.Equal({"1", "2", "53"}, {d.DateToWeekNumber(#1/1/2025#), d.DateToWeekNumber(#1/5/2025#), d.DateToWeekNumber(#12/31/2024#)})
-        Assert.Equal({#1/5/2025#, #3/9/2025#}, {d.WeekNumberToDate(1, 2025), d.WeekNumberToDate(10, 2025)})
+        Assert.Equal({#1/1/2025#, #1/5/2025#, #3/2/2025#, #1/8/2023#}, {d.WeekNumberToDate(1, 2025), d.WeekNumberToDate(2, 2025), d.WeekNumberToDate(10, 2025), d.WeekNumberToDate(2, 2023)})
         Assert.Equal({#2/3/2025#, #6/1/2025#}, {DateTimeUtilites.FirstDateOfMonth(#2/14/2025#, DayOfWeek.Monday), DateTimeUtilites.FirstDateOfMonth(#6/10/2025#, DayOfWeek.Sunday)})
     End Sub
 

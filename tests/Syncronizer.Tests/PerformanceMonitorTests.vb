@@ -28,6 +28,10 @@ Public Class PerformanceMonitorTests
         Dim ticks As Long = Stopwatch.GetTimestamp()
         pm.SetTimestamp("Stamp", cat)
         Assert.InRange(pm.perfCounter.RawValue, ticks, Stopwatch.GetTimestamp())
+        ' Writing to a category that is not there yet registers it first.
+        pm.OverwriteCounter("Late", cat & "Late", 7)
+        Assert.True(PerformanceCounterCategory.Exists(cat & "Late"))
+        Assert.Equal(7L, pm.perfCounter.RawValue)
     End Sub
 
 End Class

@@ -80,6 +80,7 @@ Public Class SQLConnectionTests
         Assert.NotEqual("pw1", ht("SQLDBPassword"))
         Dim key As String = "SqlSettings" & Guid.NewGuid().ToString("N")
         Assert.True(sql.SaveConfiguration(RegistryHive.LocalMachine, key))
+        Assert.NotEqual("pw1", Microsoft.Win32.Registry.LocalMachine.OpenSubKey(key).GetValue("SQLDBPassword"))
         Dim fromTable As New SQLConnection(), fromRegistry As New SQLConnection()
         Assert.True(fromTable.GetConfiguration(ht))
         Assert.True(fromRegistry.GetConfiguration(RegistryHive.LocalMachine, key))

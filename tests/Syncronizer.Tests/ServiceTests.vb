@@ -109,6 +109,7 @@ Public Class ServiceTests
     Private Shared Sub WorkerAndRestart()
         Dim svc As New TickService()
         svc.Start()
+        Dim listeners As Integer = Trace.Listeners.Count
         Threading.Thread.Sleep(2500)
         ' A tick a second: the worker waits on Interrupt instead of spinning.
         Assert.InRange(svc.Ticks, 2, 4)
@@ -118,6 +119,8 @@ Public Class ServiceTests
 
         svc.Restart()
         Assert.True(svc.Running)
+        ' Restart's Initialize replaces the console and log listeners, it does not add more.
+        Assert.Equal(listeners, Trace.Listeners.Count)
         Assert.True(WaitFor(Function() svc.Ticks >= ticks + 2))
         svc.Shutdown()
         ticks = svc.Ticks

@@ -276,7 +276,11 @@ Public Class DateTimeUtilites
 
     Public Function WeekNumberToDate(ByVal WeekNumber As Integer, ByVal Year As Integer) As Date
         Dim dtReturn As Date = FirstDateOfMonth(CDate("01/01/" & CStr(Year)), DayOfWeek.Sunday)
+        ' Week 1 holds January 1, so the weeks start on the Sunday on or before that day; week 1
+        ' itself gives January 1, the first day DateToWeekNumber numbers 1.
+        If dtReturn.Day > 1 Then dtReturn = DateAdd(DateInterval.Day, -7, dtReturn)
         Dim weekReturn As Date = DateAdd(DateInterval.WeekOfYear, WeekNumber - 1, dtReturn)
+        If weekReturn.Year < Year Then weekReturn = CDate("01/01/" & CStr(Year))
         Return weekReturn
     End Function
 

@@ -261,7 +261,7 @@ Public Class SQLConnection
             ck.SetValue("SQLDBName", _SQLDBName, RegistryValueKind.String)
             ck.SetValue("SQLDBServer", _SQLDBServer, RegistryValueKind.String)
             ck.SetValue("SQLDBUserID", _SQLDBUserID, RegistryValueKind.String)
-            ck.SetValue("SQLDBPassword", _SQLDBPassword, RegistryValueKind.String)
+            ck.SetValue("SQLDBPassword", Encryptor.Encrypt(_SQLDBPassword, EncryptionKey), RegistryValueKind.String)
             ck.SetValue("SQLDBConnectionRetry", _SQLConnectionRetry.ToString, RegistryValueKind.String)
             If _SQLDBUseDefaultCredentials Then
                 ck.SetValue("SQLDBUseDefaultCredentials", "1", RegistryValueKind.String)

@@ -380,6 +380,8 @@ Public Class iSeriesConnection
             GC.Collect()
             Return True
         Else
+            sqlReader.Close()
+            sqlReader = Nothing
             Return False
         End If
 

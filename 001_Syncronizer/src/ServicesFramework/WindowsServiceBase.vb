@@ -24,6 +24,9 @@ Public MustInherit Partial Class WindowsServiceBase
     Private _ShutdownRequested As Boolean
     Private _running As Boolean
     Private _startTime As DateTime
+    ' The trace listeners Initialize added, so that a later Initialize (Restart) replaces them.
+    Private _consoleListener As TraceListener
+    Private _logListener As TraceListener
 
     Private _interruptEvent As AutoResetEvent
 
@@ -214,18 +217,22 @@ Public MustInherit Partial Class WindowsServiceBase
 
         If _Console Is Nothing Then
             sMode = "Console"
-            Trace.Listeners.Add(New ConsoleTraceListener)
+            If _consoleListener Is Nothing Then _consoleListener = New ConsoleTraceListener : Trace.Listeners.Add(_consoleListener)
         End If
 
         ' GET LOGFILE FULLY QUALIFIED PATH AND NAME
         Dim logFile As String = IO.Path.GetDirectoryName(New Uri(System.Reflection.Assembly.GetEntryAssembly.CodeBase).LocalPath) _
             & "\" & IO.Path.GetFileNameWithoutExtension(New Uri(System.Reflection.Assembly.GetEntryAssembly.CodeBase).LocalPath) & ".Log"
 
+        ' The log an earlier Initialize opened is closed first, so that it can be deleted.
+        If _logListener IsNot Nothing Then Trace.Listeners.Remove(_logListener) : _logListener.Close()
+
         ' DELETE LOGFILE IF IT EXISTS
         If IO.File.Exists(logFile) Then IO.File.Delete(logFile)
 
         ' ADD LOGFILE TRACE LISTENER
-        Trace.Listeners.Add(New RotatingTextWriterTraceListener(logFile))
+        _logListener = New RotatingTextWriterTraceListener(logFile)
+        Trace.Listeners.Add(_logListener)
 
         Trace.Flush()
 

@@ -395,7 +395,7 @@ Public Class ActiveDirectoryUtilities
             If de.Properties.Contains(pName) Then
                 de.Properties(pName).Value = pValue.Value
             Else
-                de.Properties(pName).Add(pValue)
+                de.Properties(pName).AddRange(pValue)
             End If
         End If
     End Sub
@@ -641,11 +641,13 @@ Public Class ActiveDirectoryUtilities
         Dim searcher As New DirectorySearcher(de)
         searcher.Filter = "(objectClass=computer)"
         Dim sr As SearchResult
-        For Each sr In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each sr In results
             If Not cReturn.Contains(sr.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(sr.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -655,11 +657,13 @@ Public Class ActiveDirectoryUtilities
         Dim searcher As New DirectorySearcher(de)
         searcher.Filter = "(objectClass=group)"
         Dim sr As SearchResult
-        For Each sr In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each sr In results
             If Not cReturn.Contains(sr.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(sr.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -672,11 +676,13 @@ Public Class ActiveDirectoryUtilities
         searcher.PageSize = 32000
         searcher.Filter = "(objectClass=user)"
         Dim sr As SearchResult
-        For Each sr In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each sr In results
             If Not cReturn.Contains(sr.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(sr.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -687,11 +693,13 @@ Public Class ActiveDirectoryUtilities
         searcher.PageSize = 32000
         searcher.Filter = "(objectClass=contact)"
         Dim sr As SearchResult
-        For Each sr In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each sr In results
             If Not cReturn.Contains(sr.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(sr.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -701,11 +709,13 @@ Public Class ActiveDirectoryUtilities
         Dim searcher As New DirectorySearcher(de)
         searcher.Filter = "(objectClass=organizationalunit)"
         Dim sr As SearchResult
-        For Each sr In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each sr In results
             If Not cReturn.Contains(sr.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(sr.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -1203,7 +1213,7 @@ Public Class ActiveDirectoryUtilities
 
     Public Function ParseLDAPObjectContextForDN(ByVal ObjectContext As String) As String
         If ObjectContext.ToUpper.Trim.ToString.Contains("LDAP://") Then
-            ObjectContext = ObjectContext.Substring(ObjectContext.ToUpper.IndexOf("CN="))
+            ObjectContext = System.Text.RegularExpressions.Regex.Match(ObjectContext, "(CN|OU|DC)=.*", System.Text.RegularExpressions.RegexOptions.IgnoreCase).Value
         End If
         Return ObjectContext
     End Function
@@ -1473,11 +1483,13 @@ Public Class ActiveDirectoryUtilities
         partitionsSearch.PropertiesToLoad.Add("nCName")
         partitionsSearch.PropertiesToLoad.Add("dnsRoot")
         Dim v_Search As SearchResult
-        For Each v_Search In partitionsSearch.FindAll
+        Dim results As SearchResultCollection = partitionsSearch.FindAll
+        For Each v_Search In results
             If Not cReturn.Contains(v_Search.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(v_Search.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -1490,11 +1502,13 @@ Public Class ActiveDirectoryUtilities
         searcher.PageSize = 32000
         searcher.Filter = "(primaryGroupID=516)"
         Dim v_Search As SearchResult
-        For Each v_Search In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each v_Search In results
             If Not cReturn.Contains(v_Search.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(v_Search.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -1509,11 +1523,13 @@ Public Class ActiveDirectoryUtilities
         searcher.PageSize = 32000
         searcher.Filter = "(primaryGroupID=516)"
         Dim v_Search As SearchResult
-        For Each v_Search In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each v_Search In results
             If Not cReturn.Contains(v_Search.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(v_Search.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -1535,11 +1551,13 @@ Public Class ActiveDirectoryUtilities
         searcher.PageSize = 32000
         searcher.Filter = "(objectClass=organizationalunit)"
         Dim sr As SearchResult
-        For Each sr In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each sr In results
             If Not cReturn.Contains(sr.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(sr.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -1552,11 +1570,13 @@ Public Class ActiveDirectoryUtilities
         searcher.PageSize = 32000
         searcher.Filter = "(objectClass=computer)"
         Dim sr As SearchResult
-        For Each sr In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each sr In results
             If Not cReturn.Contains(sr.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(sr.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -1572,11 +1592,13 @@ Public Class ActiveDirectoryUtilities
         searcher.PageSize = 32000
         searcher.Filter = "(objectClass=user)"
         Dim sr As SearchResult
-        For Each sr In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each sr In results
             If Not cReturn.Contains(sr.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(sr.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -1590,11 +1612,13 @@ Public Class ActiveDirectoryUtilities
         searcher.PageSize = 32000
         searcher.Filter = "(objectClass=contact)"
         Dim sr As SearchResult
-        For Each sr In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each sr In results
             If Not cReturn.Contains(sr.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(sr.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -1608,11 +1632,13 @@ Public Class ActiveDirectoryUtilities
         searcher.PageSize = 32000
         searcher.Filter = "(objectClass=group)"
         Dim sr As SearchResult
-        For Each sr In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each sr In results
             If Not cReturn.Contains(sr.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(sr.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 
@@ -1626,11 +1652,13 @@ Public Class ActiveDirectoryUtilities
         searcher.PageSize = 32000
         searcher.Filter = "(objectClass=inetOrgPerson)"
         Dim sr As SearchResult
-        For Each sr In searcher.FindAll
+        Dim results As SearchResultCollection = searcher.FindAll
+        For Each sr In results
             If Not cReturn.Contains(sr.GetDirectoryEntry.Name.ToString) Then
                 cReturn.Add(sr.GetDirectoryEntry)
             End If
         Next
+        results.Dispose()
         Return cReturn
     End Function
 

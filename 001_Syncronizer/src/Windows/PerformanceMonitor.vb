@@ -59,23 +59,25 @@ Public Class PerformanceMonitor
     ''' <param name="Category">The category counter to record the timestamp to.</param>
     Public Sub WriteTimeToCounter(ByVal Name As String, ByVal Category As String)
         Dim Counter As New CounterCreationData
-        ' A missing category only queues Name in Counters; the category is not registered here.
-        If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name)
+        ' A missing category is registered here with Name and the definitions queued before it.
+        If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name) : CreateCategory(Category, Category, PerformanceCounterCategoryType.SingleInstance)
         perfCounter = New PerformanceCounter(Category, Name, False)
         ' The digits are in yyyyMMddHHmmssfff order, 17 in all, so later times give larger values.
-        ' The largest possible value is still below Long.MaxValue, which has 19 digits.
-        perfCounter.RawValue = CLng(String.Concat(Now.Year.ToString, _
-                                    Now.Month.ToString.PadLeft(2, "0"c), _
-                                    Now.Day.ToString.PadLeft(2, "0"c), _
-                                    Now.Hour.ToString.PadLeft(2, "0"c), _
-                                    Now.Minute.ToString.PadLeft(2, "0"c), _
-                                    Now.Second.ToString.PadLeft(2, "0"c), _
-                                    Now.Millisecond.ToString.PadLeft(3, "0"c)))
+        ' The largest possible value is still below Long.MaxValue, which has 19 digits. Every
+        ' part comes from the same instant.
+        Dim time As Date = Now
+        perfCounter.RawValue = CLng(String.Concat(time.Year.ToString, _
+                                    time.Month.ToString.PadLeft(2, "0"c), _
+                                    time.Day.ToString.PadLeft(2, "0"c), _
+                                    time.Hour.ToString.PadLeft(2, "0"c), _
+                                    time.Minute.ToString.PadLeft(2, "0"c), _
+                                    time.Second.ToString.PadLeft(2, "0"c), _
+                                    time.Millisecond.ToString.PadLeft(3, "0"c)))
     End Sub
 
     Public Sub IncrementCounter(ByVal Name As String, ByVal Category As String)
         Dim Counter As New CounterCreationData
-        If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name)
+        If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name) : CreateCategory(Category, Category, PerformanceCounterCategoryType.SingleInstance)
         perfCounter = New PerformanceCounter(Category, Name, False)
         Try
             perfCounter.Increment()
@@ -87,7 +89,7 @@ Public Class PerformanceMonitor
 
     Public Sub IncrementCounter(ByVal Name As String, ByVal Category As String, ByVal IncrementBy As Long)
         Dim Counter As New CounterCreationData
-        If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name)
+        If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name) : CreateCategory(Category, Category, PerformanceCounterCategoryType.SingleInstance)
         perfCounter = New PerformanceCounter(Category, Name, False)
         Try
             perfCounter.IncrementBy(IncrementBy)
@@ -100,7 +102,7 @@ Public Class PerformanceMonitor
     Public Sub OverwriteCounter(ByVal Name As String, ByVal Category As String, ByVal CounterValue As Long)
         Try
             Dim Counter As New CounterCreationData
-            If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name)
+            If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name) : CreateCategory(Category, Category, PerformanceCounterCategoryType.SingleInstance)
             perfCounter = New PerformanceCounter(Category, Name, False)
             ' Any failure is swallowed and the counter keeps its old value.
             perfCounter.RawValue = CounterValue
@@ -110,7 +112,7 @@ Public Class PerformanceMonitor
 
     Public Sub SetTimestamp(ByVal Name As String, ByVal Category As String)
         Dim Counter As New CounterCreationData
-        If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name)
+        If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name) : CreateCategory(Category, Category, PerformanceCounterCategoryType.SingleInstance)
         perfCounter = New PerformanceCounter(Category, Name, False)
         ' This stores Stopwatch ticks, not DateTime ticks. Divide differences by
         ' Stopwatch.Frequency to get seconds.
@@ -118,7 +120,7 @@ Public Class PerformanceMonitor
     End Sub
 
     Public Sub NextValue(ByVal Name As String, ByVal Category As String)
-        If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name)
+        If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name) : CreateCategory(Category, Category, PerformanceCounterCategoryType.SingleInstance)
         perfCounter = New PerformanceCounter(Category, Name, False)
         ' The computed value is discarded; the call only takes a sample.
         perfCounter.NextValue()

@@ -143,10 +143,10 @@ Public Class WindowsRegistry
             ' calls that default to RegistryPath use this path.
             _RegistryKeyPath = RegistryKeyPath
             Dim value As Object = reg.GetValue(RegistryKey)
-            ' The first matching case wins. The Array test comes first so a multi-string is
-            ' returned as String().
+            ' The first matching case wins. A multi-string is returned as String(); binary data
+            ' stays a Byte() under Case Else.
             Select Case True
-                Case TypeOf value Is Array
+                Case TypeOf value Is String()
                     Return CType(reg.GetValue(RegistryKey), String())
                 Case TypeOf value Is String
                     Return reg.GetValue(RegistryKey).ToString()
@@ -537,6 +537,7 @@ Public Class WindowsRegistry
             ' A value that does not exist raises an error, which is recorded like any other
             ' failure.
             reg.DeleteValue(RegistryKeyValue)
+            reg.Close()
         Catch ex As Exception
             _LastException = ex
             Try

@@ -131,6 +131,11 @@ Namespace System.DirectoryServices
             Return _values.Count - 1
         End Function
 
+        Public Sub AddRange(ByVal value As PropertyValueCollection)
+            _values.AddRange(value.Values)
+            Changed = True
+        End Sub
+
         Public Function Contains(ByVal value As Object) As Boolean
             Return _values.Contains(value)
         End Function
