@@ -94,7 +94,7 @@ Public Class Contact
             Return _country
         End Get
         Set(ByVal value As String)
-            SetPropertyValue("Co", _country, value)
+            SetPropertyValue("Country", _country, value)
         End Set
     End Property
     Private _company As String
@@ -174,7 +174,7 @@ Public Class Contact
             Return _telephone
         End Get
         Set(ByVal value As String)
-            SetPropertyValue("Phone", _telephone, value)
+            SetPropertyValue("telephone", _telephone, value)
         End Set
     End Property
     Private _othertelephone As String
@@ -184,7 +184,7 @@ Public Class Contact
             Return _othertelephone
         End Get
         Set(ByVal value As String)
-            SetPropertyValue("OtherPhone", _othertelephone, value)
+            SetPropertyValue("othertelephone", _othertelephone, value)
         End Set
     End Property
     Private _homephone As String
@@ -454,7 +454,7 @@ Public Class Contact
             Return _x500
         End Get
         Set(ByVal value As String)
-            SetPropertyValue("x500", _x500, value)
+            SetPropertyValue("X500", _x500, value)
         End Set
     End Property
     Private _legacyExchangeDN As String

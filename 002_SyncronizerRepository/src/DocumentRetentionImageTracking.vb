@@ -348,7 +348,7 @@ Public Class DocumentRetentionImageTracking
             Return _ActionSendNotificationEmailCompleted
         End Get
         Set(ByVal Value As Boolean)
-            SetPropertyValue(Of Boolean)("ActionSendNotificationEMailComplete", _ActionSendNotificationEmailCompleted, Value)
+            SetPropertyValue(Of Boolean)("ActionSendNotificationEmailComplete", _ActionSendNotificationEmailCompleted, Value)
         End Set
     End Property
     Dim _ActionSendNotificationEmailCompleted As Boolean

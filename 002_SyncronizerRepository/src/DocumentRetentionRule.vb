@@ -108,7 +108,7 @@ Public Class DocumentRetentionRule
             Return _ActionSendNotificationEmail
         End Get
         Set(ByVal Value As Boolean)
-            SetPropertyValue(Of Boolean)("ActionSendNotificationEMail", _ActionSendNotificationEmail, Value)
+            SetPropertyValue(Of Boolean)("ActionSendNotificationEmail", _ActionSendNotificationEmail, Value)
         End Set
     End Property
     Dim _ActionSendNotificationEmail As Boolean

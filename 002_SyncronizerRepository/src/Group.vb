@@ -219,7 +219,7 @@ Public Class Group
             Return _x500
         End Get
         Set(ByVal value As String)
-            SetPropertyValue(Of String)("x500", _x500, value)
+            SetPropertyValue(Of String)("X500", _x500, value)
         End Set
     End Property
 

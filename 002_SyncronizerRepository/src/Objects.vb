@@ -201,7 +201,7 @@ Public Class User
             Return _country
         End Get
         Set(ByVal value As String)
-            SetPropertyValue("Co", _country, value)
+            SetPropertyValue("Country", _country, value)
         End Set
     End Property
     Private _company As String
@@ -281,7 +281,7 @@ Public Class User
             Return _telephone
         End Get
         Set(ByVal value As String)
-            SetPropertyValue("Phone", _telephone, value)
+            SetPropertyValue("telephone", _telephone, value)
         End Set
     End Property
     Private _othertelephone As String
@@ -291,7 +291,7 @@ Public Class User
             Return _othertelephone
         End Get
         Set(ByVal value As String)
-            SetPropertyValue("OtherPhone", _othertelephone, value)
+            SetPropertyValue("othertelephone", _othertelephone, value)
         End Set
     End Property
     Private _homephone As String
@@ -572,7 +572,7 @@ Public Class User
             Return _x500
         End Get
         Set(ByVal value As String)
-            SetPropertyValue("x500", _x500, value)
+            SetPropertyValue("X500", _x500, value)
         End Set
     End Property
 
@@ -799,7 +799,7 @@ Public Class [Transaction]
             Return _processed
         End Get
         Set(ByVal value As Boolean)
-            SetPropertyValue("Proccessed", _processed, value)
+            SetPropertyValue("Processed", _processed, value)
         End Set
     End Property
 

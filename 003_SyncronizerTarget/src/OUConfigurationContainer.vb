@@ -92,18 +92,19 @@ Public Class OUConfigurationContainer
             catalog.Catalogs.Add(New AssemblyCatalog(Reflection.Assembly.GetExecutingAssembly))
             Dim dirCatalog As New DirectoryInfo(System.Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\Identity Syncronizer\plugins\")
             ' Only Syncronizer.Target.*.dll files in the plug-ins folder are loaded, besides this
-            ' assembly's own exports.
-            For Each fInfo As FileInfo In dirCatalog.GetFiles("Syncronizer.Target.*.dll")
-                assemb = Assembly.LoadFile(fInfo.FullName)
-                Dim publicKey As Byte() = assemb.GetName.GetPublicKey()
-                catalog.Catalogs.Add(New AssemblyCatalog(assemb))
-            Next
+            ' assembly's own exports. Without the folder only those exports are composed.
+            If dirCatalog.Exists Then
+                For Each fInfo As FileInfo In dirCatalog.GetFiles("Syncronizer.Target.*.dll")
+                    assemb = Assembly.LoadFile(fInfo.FullName)
+                    Dim publicKey As Byte() = assemb.GetName.GetPublicKey()
+                    catalog.Catalogs.Add(New AssemblyCatalog(assemb))
+                Next
+            End If
 
             Me.compContainer = New CompositionContainer(catalog)
             Me.compContainer.SatisfyImportsOnce(Me)
         Catch ex As System.ComponentModel.Composition.CompositionException
-            ' Composition and type-load errors reach the caller; any other error, such as a
-            ' missing plug-in folder, is ignored.
+            ' Composition and type-load errors reach the caller; any other error is ignored.
             Throw ex
         Catch ex1 As System.Reflection.ReflectionTypeLoadException
             Throw ex1

@@ -458,6 +458,9 @@ Public Class PluginiSeries
                 pendingUpdates = TargetType.None
             End If
 
+            ' The connection Initialize opened is released; a later command reconnects.
+            If _Connection IsNot Nothing Then _Connection.Disconnect()
+
             ' Return operation success
             Return targetsuccess
         End If
@@ -613,7 +616,7 @@ Public Class PluginiSeries
     ''' parenthesis would close or open one, and a quote would start a quoted string, so any of
     ''' these rejects the value. An empty string passes.
     ''' </summary>
-    Private Shared Function IsCommandValue(ByVal value As String) As Boolean
+    Friend Shared Function IsCommandValue(ByVal value As String) As Boolean
         For Each c As Char In value
             If Char.IsWhiteSpace(c) OrElse Char.IsControl(c) OrElse c = "("c OrElse c = ")"c OrElse c = "'"c OrElse c = """"c Then
                 Return False
@@ -624,7 +627,7 @@ Public Class PluginiSeries
 
     ''' <summary>
     ''' Must run before Process. It sets the transaction and user and opens the connection that the
-    ''' command methods use.
+    ''' command methods use; Process disconnects it at its end.
     ''' </summary>
     Public Sub Initialize(ByRef Transaction As Repository.Transaction, ByRef user As Repository.User)
         _Transaction = Transaction

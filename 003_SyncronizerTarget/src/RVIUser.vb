@@ -212,6 +212,7 @@ Public Class RVIUser
         If Reader.RecordsAffected > 0 Then
             RVIINSPF_WasDeleted = True
         End If
+        Reader.Close()
 
         'delete user from RVNETMPF
         SQL = "DELETE FROM RVNETMPF WHERE trim(NMUSER)='" + SqlText(Id.ToUpper.Trim) + "'"
@@ -283,16 +284,19 @@ Public Class RVIUser
             ' Creates the group's own row, with zero sequence and system values, before any member
             ' row refers to it.
             Sql = "INSERT INTO RVWCMUPF (PGMSEQ, PGDSEQ, RGSYS, RGUSR) VALUES ('0', '0', '0', '" + SqlText(Name) + "')"
+            Reader.Close()
             Reader = iSeries.ExecuteSQL(Sql)
             If Reader.RecordsAffected <= 0 Then
                 Throw New ArgumentException("Could not create default group.")
             End If
         End If
+        Reader.Close()
 
         Sql = "SELECT * FROM RVWCMUPF WHERE trim(RGGRP) = '" + SqlText(Name) + "' AND trim(RGUSR) = '" + SqlText(Id.ToUpper.Trim) + "'"
         Reader = iSeries.ExecuteSQL(Sql)
         If Reader.HasRows = False Then
             Sql = "INSERT INTO RVWCMUPF (RGGRP, PGMSEQ, PGDSEQ, RGSYS, RGUSR) VALUES ('" + SqlText(Name) + "', '0', '0', '0', '" + SqlText(Id.ToUpper.Trim) + "')"
+            Reader.Close()
             Reader = iSeries.ExecuteSQL(Sql)
             If Reader.RecordsAffected > 0 Then
                 Reader.Close()
@@ -336,16 +340,19 @@ Public Class RVIUser
         Dim Reader As System.Data.Odbc.OdbcDataReader = iSeries.ExecuteSQL(Sql)
         If Reader.HasRows = False Then
             Sql = "INSERT INTO RVWCMUPF (PGMSEQ, PGDSEQ, RGSYS, RGUSR) VALUES ('0', '0', '0', '" + SqlText(Name) + "')"
+            Reader.Close()
             Reader = iSeries.ExecuteSQL(Sql)
             If Reader.RecordsAffected <= 0 Then
                 Throw New ArgumentException("Could not create group.")
             End If
         End If
+        Reader.Close()
 
         Sql = "SELECT * FROM RVWCMUPF WHERE trim(RGGRP) = '" + SqlText(Name) + "' AND trim(RGUSR) = '" + SqlText(Id.ToUpper.Trim) + "'"
         Reader = iSeries.ExecuteSQL(Sql)
         If Reader.HasRows = False Then
             Sql = "INSERT INTO RVWCMUPF (RGGRP, PGMSEQ, PGDSEQ, RGSYS, RGUSR) VALUES ('" + SqlText(Name) + "', '0', '0', '0', '" + SqlText(Id.ToUpper.Trim) + "')"
+            Reader.Close()
             Reader = iSeries.ExecuteSQL(Sql)
             If Reader.RecordsAffected > 0 Then
                 Reader.Close()
@@ -359,6 +366,7 @@ Public Class RVIUser
                 Return False
             End If
         Else
+            Reader.Close()
             Return True
         End If
 
@@ -387,17 +395,20 @@ Public Class RVIUser
         Dim Reader As System.Data.Odbc.OdbcDataReader = iSeries.ExecuteSQL(Sql)
         If Reader.HasRows = False Then
             Sql = "INSERT INTO RVWCMUPF (PGMSEQ, PGDSEQ, RGSYS, RGUSR) VALUES ('0', '0', '0', '" + SqlText(Name) + "')"
+            Reader.Close()
             Reader = iSeries.ExecuteSQL(Sql)
             If Reader.RecordsAffected <= 0 Then
                 Throw New ArgumentException("Could not create group. ")
             End If
         End If
+        Reader.Close()
 
         Sql = "SELECT * FROM RVWCMUPF WHERE trim(RGGRP) = '" + SqlText(Name) + "' AND trim(RGUSR) = '" + SqlText(Id.ToUpper.Trim) + "'"
         Reader = iSeries.ExecuteSQL(Sql)
         If Reader.HasRows = True Then
             'user is a member of the group specified, so remove the membership
             Sql = "DELETE FROM RVWCMUPF WHERE trim(RGGRP) = '" + SqlText(Name) + "' AND trim(RGUSR) = '" + SqlText(Id.ToUpper.Trim) + "'"
+            Reader.Close()
             Reader = iSeries.ExecuteSQL(Sql)
             If Reader.RecordsAffected > 0 Then
                 Reader.Close()
@@ -411,6 +422,7 @@ Public Class RVIUser
                 Return False
             End If
         Else
+            Reader.Close()
             Return True
         End If
     End Function
@@ -488,14 +500,17 @@ Public Class RVIUser
         If Reader.RecordsAffected > 0 Then
             'delete record from RVWSECP2
             Sql = "DELETE FROM RVWSECP2 WHERE trim(P2SYS)='" + SqlText(system.Trim) + "' AND trim(P2USER)='" + SqlText(Id.ToUpper.ToString) + "'"
+            Reader.Close()
             Reader = iSeries.ExecuteSQL(Sql)
 
             'delete record from RVUSRVPF
             Sql = "DELETE FROM RVUSRVPF WHERE trim(USSYS)='" + SqlText(system.Trim) + "' AND trim(USUSR)='" + SqlText(Id.ToUpper.ToString) + "'"
+            Reader.Close()
             Reader = iSeries.ExecuteSQL(Sql)
 
             'delete record from RVNETMPF
             Sql = "DELETE FROM RVNETMPF WHERE trim(NMSYS)='" + SqlText(system.Trim) + "' AND trim(NMUSER)='" + SqlText(Id.ToUpper.ToString) + "'"
+            Reader.Close()
             Reader = iSeries.ExecuteSQL(Sql)
 
             Reader.Close()
@@ -562,14 +577,17 @@ Public Class RVIUser
             ' uses the untrimmed value.
             If Not value.Trim = String.Empty Then
                 Sql = "INSERT INTO RVDSEC3F (ILSYS#, ILIND#, ILVAL, ILUSR#, ILINC) VALUES ('" + SqlText(system.Trim) + "', '" + index.ToString.PadLeft(2, "0") + "', '" + SqlText(value.Trim) + "', '" + SqlText(Id.ToUpper.Trim) + "', 'I')"
+                Reader.Close()
                 Reader = iSeries.ExecuteSQL(Sql)
                 If Reader.RecordsAffected <= 0 Then
+                    Reader.Close()
                     Return False
                 End If
             End If
         End If
 
         Sql = "SELECT * FROM RVNETMPF WHERE trim(NMUSER)='" + SqlText(Id.ToUpper.Trim) + "' AND trim(NMSYS) = '" + SqlText(system.Trim) + "'"
+        Reader.Close()
         Reader = iSeries.ExecuteSQL(Sql)
         userHasEntry = Reader.HasRows
         nmIXC1 = "N"
@@ -599,8 +617,10 @@ Public Class RVIUser
                      "'N','N','N','N','N','N'" + _
                   ")"
 
+            Reader.Close()
             Reader = iSeries.ExecuteSQL(Sql)
             If Reader.RecordsAffected <= 0 Then
+                Reader.Close()
                 Return False
             End If
         End If
@@ -683,8 +703,10 @@ Public Class RVIUser
         End If
 
 
+        Reader.Close()
         Reader = iSeries.ExecuteSQL(Sql)
         If Reader.RecordsAffected <= 0 Then
+            Reader.Close()
             Return False
         End If
 
@@ -699,16 +721,20 @@ Public Class RVIUser
         ' WSVIEW, WSCONS and WSPROT hold one character per index, and index n uses position n-1:
         ' index 3 is the third character.
         Sql = "SELECT * FROM RVWSECPF WHERE trim(WSUSER)='" + SqlText(Id.ToUpper.Trim) + "' AND trim(WSSYS) = '" + SqlText(system.Trim) + "'"
+        Reader.Close()
         Reader = iSeries.ExecuteSQL(Sql)
         userHasEntry = Reader.HasRows
         If userHasEntry = False Then
             Sql = "INSERT INTO RVWSECPF (WSUSER, WSSYS) VALUES ('" + SqlText(Id.ToUpper.Trim) + "', '" + SqlText(system.Trim) + "')"
+            Reader.Close()
             Reader = iSeries.ExecuteSQL(Sql)
             If Reader.RecordsAffected <= 0 Then
+                Reader.Close()
                 Return False
             End If
             'run select again to retrieve data in case of insert row
             Sql = "SELECT * FROM RVWSECPF WHERE trim(WSUSER)='" + SqlText(Id.ToUpper.Trim) + "' AND trim(WSSYS) = '" + SqlText(system.Trim) + "'"
+            Reader.Close()
             Reader = iSeries.ExecuteSQL(Sql)
         End If
 
@@ -763,8 +789,10 @@ Public Class RVIUser
 
         'update the RVWSECPF record
         Sql = "UPDATE RVWSECPF SET WSVIEW='" + tempwsview.ToString + "', WSCONS='" + tempwscons.ToString + "', WSPROT='" + tempwsprot.ToString + "' WHERE trim(WSUSER)='" + SqlText(Id.ToUpper.Trim) + "' AND trim(WSSYS) = '" + SqlText(system.Trim) + "'"
+        Reader.Close()
         Reader = iSeries.ExecuteSQL(Sql)
         If Reader.RecordsAffected <= 0 Then
+            Reader.Close()
             Return False
         End If
 

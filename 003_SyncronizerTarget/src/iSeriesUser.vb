@@ -61,6 +61,8 @@ Public Class iSeriesUser
             Throw New System.ArgumentException("iSeries user names cannot exceed 10 digits.")
         End If
 
+        If Not PluginiSeries.IsCommandValue(Password.Trim) Then Throw New System.ArgumentException("Password contains characters not allowed in an iSeries command.")
+
         Return iSeries.ExecuteCommand(cmd)
 
     End Function
@@ -119,6 +121,7 @@ Public Class iSeriesUser
         If Me.Id.Length > MaxObjectLength Then
             Throw New System.ArgumentException("iSeries user names cannot exceed 10 digits.")
         End If
+        If Not PluginiSeries.IsCommandValue(password.Trim) Then Throw New System.ArgumentException("Password contains characters not allowed in an iSeries command.")
         Return iSeries.ExecuteCommand(cmd)
     End Function
 
@@ -160,7 +163,7 @@ Public Class iSeriesUser
                        groupProfile, _
                        accountingCode, _
                        outputQueStr, _
-                       description, _
+                       description.Replace("'", "''"), _
                        initialMenuLibrary, _
                        initialMenu, _
                        limitCapability, _
@@ -173,6 +176,10 @@ Public Class iSeriesUser
 
         If Me.Id.Length > MaxObjectLength Then
             Throw New System.ArgumentException("iSeries user names cannot exceed 10 digits.")
+        End If
+
+        If Not {password.Trim, initialProgramStr, jobDesc, jobDescLibrary, owner, groupProfile, accountingCode, outputQueStr, initialMenu, initialMenuLibrary, limitCapability, attentionProgramStr, spcautority.Replace(" ", "")}.All(AddressOf PluginiSeries.IsCommandValue) Then
+            Throw New System.ArgumentException("A profile value contains characters not allowed in an iSeries command.")
         End If
 
         Return iSeries.ExecuteCommand(cmd)
@@ -223,7 +230,7 @@ Public Class iSeriesUser
                         groupProfile, _
                         accountingCode, _
                         outputQueStr, _
-                        description, _
+                        description.Replace("'", "''"), _
                         initialMenuLibrary, _
                         initialMenu, _
                         limitCapability, _
@@ -236,6 +243,10 @@ Public Class iSeriesUser
 
         If Me.Id.Length > MaxObjectLength Then
             Throw New System.ArgumentException("iSeries user names cannot exceed 10 digits.")
+        End If
+
+        If Not {password.Trim, initialProgramStr, jobDesc, jobDescLibrary, owner, groupProfile, accountingCode, outputQueStr, initialMenu, initialMenuLibrary, limitCapability, attentionProgramStr, spcautority.Replace(" ", "")}.All(AddressOf PluginiSeries.IsCommandValue) Then
+            Throw New System.ArgumentException("A profile value contains characters not allowed in an iSeries command.")
         End If
 
         Return iSeries.ExecuteCommand(cmd)

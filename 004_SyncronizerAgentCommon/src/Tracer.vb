@@ -46,7 +46,7 @@ Public Class Tracer
         ' method being traced.
         Dim sf As StackFrame = New StackFrame(2)
         Dim CallingMethod As String = sf.GetMethod.Name
-        Dim AssemblyName As String = System.Reflection.Assembly.GetCallingAssembly.FullName
+        Dim AssemblyName As String = sf.GetMethod.DeclaringType.Assembly.FullName
         AssemblyName = AssemblyName.Substring(0, AssemblyName.IndexOf(","))
         Return String.Format("{0}.{1}", AssemblyName, CallingMethod)
     End Function

@@ -397,8 +397,8 @@ Public Class Form1
         Dim ou As DirectoryEntry = Nothing
 
         Try
-            ' This entry is replaced below. The call only confirms that DisplaySpecifiers can be
-            ' reached before the per-sheet lookup.
+            ' This entry is closed and replaced below. The call only confirms that DisplaySpecifiers
+            ' can be reached before the per-sheet lookup.
             ou = util.GetDirectoryEntry("CN=DisplaySpecifiers," & util.GetConfigurationNamingContext)
 
         Catch ex As Exception
@@ -410,6 +410,7 @@ Public Class Form1
 
         s = ADGetShellPropertySheetName(AdObjectType)
 
+        ou.Close()
         Try
             ou = util.GetDirectoryEntry("CN=" & s & ",CN=" & code & ",CN=DisplaySpecifiers," & util.GetConfigurationNamingContext)
 
@@ -432,6 +433,7 @@ Public Class Form1
             End If
         Next
 
+        ou.Close()
         util = Nothing
 
         Return val2

@@ -129,9 +129,13 @@ Public Class ISeriesTests
         Assert.Equal("*DISABLED", Profile(c, u.Id.ToUpper())(0))
         Assert.True(u.ChangePassword("second2"))
         Assert.Equal("SECOND2", Profile(c, u.Id.ToUpper())(1))
+        ' A value that would end its parameter is refused before anything is sent; a quote in the text stays text.
+        Assert.Throws(Of ArgumentException)(Function() u.ChangePassword("two words"))
+        Assert.Throws(Of ArgumentException)(Function() u.UpdateUser("third3", True, "START", "MYLIB", "QDFTJOBD", "QGPL", "*USRPRF", "*NONE", "*BLANK",
+                                 "PRT01", "QUSRSYS", "Jane Roe", "MAIN", "*LIBL", "*PARTIAL", "*SYSVAL", "", "*JOBCTL;*SPLCTL)"))
         Assert.True(u.UpdateUser("third3", True, "START", "MYLIB", "QDFTJOBD", "QGPL", "*USRPRF", "*NONE", "*BLANK",
-                                 "PRT01", "QUSRSYS", "Jane Roe", "MAIN", "*LIBL", "*PARTIAL", "*SYSVAL", "", "*JOBCTL;*SPLCTL"))
-        Assert.Equal({"*ENABLED", "THIRD3", "Jane Roe", "*PARTIAL", "MYLIB/START", "QGPL/QDFTJOBD", "QUSRSYS/PRT01",
+                                 "PRT01", "QUSRSYS", "Jane O'Roe", "MAIN", "*LIBL", "*PARTIAL", "*SYSVAL", "", "*JOBCTL;*SPLCTL"))
+        Assert.Equal({"*ENABLED", "THIRD3", "Jane O'Roe", "*PARTIAL", "MYLIB/START", "QGPL/QDFTJOBD", "QUSRSYS/PRT01",
                       "*LIBL/MAIN", "*JOBCTL *SPLCTL", Nothing}, Profile(c, u.Id.ToUpper()))
         Assert.True(u.AddEimAssoc())
         Assert.Equal("*TGTSRC", Profile(c, u.Id.ToUpper())(9))

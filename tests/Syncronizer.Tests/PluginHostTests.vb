@@ -105,6 +105,19 @@ Public Class PluginHostTests
     End Sub
 
     <Fact>
+    Public Sub HostWithoutPluginsFolderOpensWithoutTabs()
+        Dim moved As String = PluginsFolder.TrimEnd("\"c) & ".away"
+        Directory.Move(PluginsFolder, moved)
+        Try
+            Using host As OUConfigurationContainer = ShownHost()
+                Assert.Empty(PartOf(Of XtraTabControl)(host, "tabAnalyzer").TabPages)
+            End Using
+        Finally
+            Directory.Move(moved, PluginsFolder)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub UnlicensedTabIsHiddenOnForceRefresh()
         Dim copy As String = PluginsFolder & "Syncronizer.Target.UnlicensedTab.dll"
         File.Copy(Path.Combine(TestBin, "Syncronizer.Target.UnlicensedTab.dll"), copy, True)

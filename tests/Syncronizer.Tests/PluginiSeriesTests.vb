@@ -122,7 +122,12 @@ Public Class PluginiSeriesTests
     Public Sub ResetPasswordPushesTheSyncedOrManualPassword()
         Configure()
         Dim u As User = NewUser("pr" & Run, sync:=True, manual:="manual4")
+        Dim sessions As Func(Of String) = Function() Host("SELECT count(*) FROM pg_stat_activity WHERE usename = current_user")(0)
+        Dim before As String = sessions()
         Assert.True(Apply(u, TransactionType.CreateUser))
+        ' Each transaction's connection is closed when Process ends.
+        Threading.Thread.Sleep(200)
+        Assert.Equal(before, sessions())
         u.Password = Encryptor.Encrypt("second2", u.ID)
         Assert.True(Apply(u, TransactionType.ResetPassword))
         Assert.Equal("SECOND2", Profile(u.ID)(1))
@@ -191,6 +196,7 @@ Public Class PluginiSeriesTests
         Call New PluginiSeries().Synchronize(repo)
         Host("UPDATE LIB.rvaarel1 SET aadesc = 'Main', aaix1 = 'Bill', aaix2 = 'Second', aaix3 = '' WHERE aaaacd = 'M'")
         Host("DELETE FROM LIB.rvsysvpf WHERE rvvalu = 'V2'")
+        Host("UPDATE LIB.rvnetmpf SET nmixv1 = CASE nmsys WHEN 'M' THEN '' ELSE 'Y' END WHERE nmuser = ?", usr)
         Call New PluginiSeries().Synchronize(repo)
 
         Dim s As Session = RepositoryTests.Open(db)
@@ -204,7 +210,7 @@ Public Class PluginiSeriesTests
         Dim u As User = New XPCollection(Of User)(s).Single(Function(x) x.ID = usr)
         Assert.True(u.Imaging)
         Assert.Equal("hostpw", Encryptor.Decrypt(u.Password, usr))
-        Assert.Equal({"M True", "N False"}, u.Permissions.Cast(Of ImageSystemPermission).
+        Assert.Equal({"M False", "N True"}, u.Permissions.Cast(Of ImageSystemPermission).
                      Select(Function(p) $"{p.System.ID} {p.Index1Visible}").OrderBy(Function(x) x))
     End Sub
 

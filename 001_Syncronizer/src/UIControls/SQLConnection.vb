@@ -336,6 +336,7 @@ Public Class SQLConnection
                     _SqlConnection.Close()
                 End If
             Catch ex
+                If _SqlConnection IsNot Nothing Then _SqlConnection.Close()
                 Cursor = Cursors.Default
             Finally
                 Cursor = Cursors.Default

@@ -69,6 +69,7 @@ Public Class IndexCache
                     GC.Collect()
                     Return False
                 End While
+                .Close()
             End With
         Catch ex As Exception
             Throw ex
@@ -284,6 +285,7 @@ Public Class IndexCache
 
             Return True
         Catch ex As Exception
+            r.TraceWriteException(ex)
             Return False
         End Try
     End Function

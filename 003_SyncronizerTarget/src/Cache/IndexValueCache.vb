@@ -44,6 +44,7 @@ Public Class IndexValueCache
                     GC.Collect()
                     Return True
                 End If
+                .Close()
             End With
         Catch ex As Exception
             Throw ex
@@ -117,6 +118,7 @@ Public Class IndexValueCache
 
             Return True
         Catch ex As Exception
+            r.TraceWriteException(ex)
             Return False
         End Try
     End Function

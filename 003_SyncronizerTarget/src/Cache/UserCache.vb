@@ -108,9 +108,9 @@ Public Class UserCache
                                 pm.System = objects2(0)
 
                                 Try
-                                    ' Only "Y" turns visibility on. Other values never turn it
-                                    ' off, and a failure reading column 0 leaves it unchanged.
-                                    If .GetString(0).Trim = "Y" Then pm.Index1Visible = True
+                                    ' Visible only when the host says "Y"; a failure reading
+                                    ' column 0 leaves it unchanged.
+                                    pm.Index1Visible = (.GetString(0).Trim = "Y")
                                 Catch ex As Exception
 
                                 End Try
@@ -135,6 +135,7 @@ Public Class UserCache
             End If
             Return True
         Catch ex As Exception
+            r.TraceWriteException(ex)
             Return False
         End Try
     End Function
