@@ -74,6 +74,7 @@ Public MustInherit Class CodeTableCache
 
             Return True
         Catch ex As Exception
+            r.TraceWriteException(ex)
             Return False
         End Try
     End Function
