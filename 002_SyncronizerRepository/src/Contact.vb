@@ -432,7 +432,7 @@ Public Class Contact
         End Set
     End Property
     Private _OID As String
-    Private ReadOnly Property UserOID As String
+    Private ReadOnly Property ContactOID As String
         Get
             Return _OID
         End Get

@@ -245,7 +245,7 @@ Public Class DocumentRetentionImageTracking
     ''' <summary>
     ''' Unlimited length, unlike the 100-character strings above, so long reason text fits.
     ''' </summary>
-    <Size(-1)> Public Property ActionSuspendProcessingReason() As String
+    <Size(SizeAttribute.Unlimited)> Public Property ActionSuspendProcessingReason() As String
         Get
             Return _ActionSuspendProcessingReason
         End Get

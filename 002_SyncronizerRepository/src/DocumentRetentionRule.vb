@@ -48,7 +48,7 @@ Public Class DocumentRetentionRule
     ''' Unlimited length. It starts as an empty string rather than Nothing, so a newly built rule
     ''' never reads as null here.
     ''' </summary>
-    <Size(-1)> Public Property SelectionCriteria() As String
+    <Size(SizeAttribute.Unlimited)> Public Property SelectionCriteria() As String
         Get
             Return _SelectionCriteria
         End Get

@@ -91,8 +91,7 @@ Public Class RepositoryChangeTrackingWrapper
     ''' since the stored cookie.
     ''' </summary>
     Public Sub CatchUp()
-        Dim res As DevExpress.Xpo.DB.Helpers.DataCacheResult = CType(Root, ICacheToCacheCommunicationCore).NotifyDirtyTables(CurrentCookie, New String(-1) {})
-        ProcessChanges(res)
+        ProcessChanges(CType(Root, ICacheToCacheCommunicationCore).NotifyDirtyTables(CurrentCookie, New String(-1) {}))
     End Sub
 
     Public Overrides ReadOnly Property SyncRoot() As Object

@@ -27,10 +27,10 @@ Public Class Group
 
     Dim _ADCN As String
     ''' <summary>
-    ''' Size(-1) maps to an unlimited-length text column. String properties without Size get XPO's
+    ''' Size(SizeAttribute.Unlimited) maps to an unlimited-length text column. String properties without Size get XPO's
     ''' default width of 100 characters.
     ''' </summary>
-    <Size(-1)> Public Property ADCN() As String
+    <Size(SizeAttribute.Unlimited)> Public Property ADCN() As String
         Get
             Return _ADCN
         End Get
@@ -66,23 +66,23 @@ Public Class Group
     ''' Members start at 1, so a new Group whose ImageDelivery is never set holds 0, which matches
     ''' neither PDF nor Spooler.
     ''' </summary>
-    Public Enum ImageDeliveryTYpes
+    Public Enum ImageDeliveryTypes
         PDF = 1
         Spooler = 2
     End Enum
-    Dim _ImageDelivery As Group.ImageDeliveryTYpes
-    Public Property ImageDelivery() As Group.ImageDeliveryTYpes
+    Dim _ImageDelivery As Group.ImageDeliveryTypes
+    Public Property ImageDelivery() As Group.ImageDeliveryTypes
         Get
             Return _ImageDelivery
         End Get
-        Set(ByVal value As Group.ImageDeliveryTYpes)
+        Set(ByVal value As Group.ImageDeliveryTypes)
             _ImageDelivery = value
         End Set
     End Property
 
 
     Dim _ADRelativeID As String
-    <Size(-1)> Public Property ADRelativeID() As String
+    <Size(SizeAttribute.Unlimited)> Public Property ADRelativeID() As String
         Get
             Return _ADRelativeID
         End Get
@@ -92,7 +92,7 @@ Public Class Group
     End Property
 
     Dim _description As String
-    <Size(-1)> Public Property Description() As String
+    <Size(SizeAttribute.Unlimited)> Public Property Description() As String
         Get
             Return _description
         End Get
@@ -171,7 +171,7 @@ Public Class Group
     Private _imagingupdated As System.DateTime
 
     Private _guid As String
-    <Size(-1)> Public Property Guid() As String
+    <Size(SizeAttribute.Unlimited)> Public Property Guid() As String
         Get
             Return _guid
         End Get
@@ -193,7 +193,7 @@ Public Class Group
     Private _windowsupdated As System.DateTime
 
     Private _Domain As String
-    <Size(-1)> Public Property Domain() As String
+    <Size(SizeAttribute.Unlimited)> Public Property Domain() As String
         Get
             Return _Domain
         End Get
@@ -204,7 +204,7 @@ Public Class Group
 
     'Active Directory Synchronization Properties
     Private _displayName As String
-    <Size(-1)> Public Property DisplayName() As String
+    <Size(SizeAttribute.Unlimited)> Public Property DisplayName() As String
         Get
             Return _displayName
         End Get
@@ -214,7 +214,7 @@ Public Class Group
     End Property
 
     Private _x500 As String
-    <Size(-1)> Public Property X500() As String
+    <Size(SizeAttribute.Unlimited)> Public Property X500() As String
         Get
             Return _x500
         End Get
@@ -224,7 +224,7 @@ Public Class Group
     End Property
 
     Private _legacyExchangeDN As String
-    <Size(-1)> Public Property LegacyExchangeDN() As String 'X500 Address
+    <Size(SizeAttribute.Unlimited)> Public Property LegacyExchangeDN() As String 'X500 Address
         Get
             Return _legacyExchangeDN
         End Get
@@ -234,7 +234,7 @@ Public Class Group
     End Property
 
     Private _proxyAddress As String
-    <Size(-1)> Public Property ProxyAddress() As String
+    <Size(SizeAttribute.Unlimited)> Public Property ProxyAddress() As String
         Get
             Return _proxyAddress
         End Get

@@ -31,7 +31,7 @@ Public Class MachineLogin
     Public Sub New()
     End Sub
 
-    <Size(-1)> _
+    <Size(SizeAttribute.Unlimited)> _
     Public Property MachineName() As String
         Get
             Return Me._machineName
@@ -42,7 +42,7 @@ Public Class MachineLogin
         End Set
     End Property
 
-    <Size(-1)> _
+    <Size(SizeAttribute.Unlimited)> _
     Public Property MachineGuid() As String
         Get
             Return Me._machineGuid
@@ -53,7 +53,7 @@ Public Class MachineLogin
         End Set
     End Property
 
-    <Size(-1)> _
+    <Size(SizeAttribute.Unlimited)> _
     Public Property User() As String
         Get
             Return Me._user
@@ -63,7 +63,7 @@ Public Class MachineLogin
         End Set
     End Property
 
-    <Size(-1)> _
+    <Size(SizeAttribute.Unlimited)> _
     Public Property UserGuid() As String
         Get
             Return Me._userGuid
@@ -73,7 +73,7 @@ Public Class MachineLogin
         End Set
     End Property
 
-    <Size(-1)> _
+    <Size(SizeAttribute.Unlimited)> _
     Public Property ProfilePath() As String
         Get
             Return _profilePath
@@ -83,7 +83,7 @@ Public Class MachineLogin
         End Set
     End Property
 
-    <Size(-1)> _
+    <Size(SizeAttribute.Unlimited)> _
     Public Property UserSID() As String
         Get
             Return Me._userSID

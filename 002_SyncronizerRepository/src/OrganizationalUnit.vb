@@ -26,10 +26,10 @@ Public Class OrganizationalUnit
     Private _oU As String
 
     ''' <summary>
-    ''' Size(-1) maps to an unlimited-length column. Properties without it, such as ID, get
+    ''' Size(SizeAttribute.Unlimited) maps to an unlimited-length column. Properties without it, such as ID, get
     ''' XPO's default string length of 100.
     ''' </summary>
-    <Size(-1)> _
+    <Size(SizeAttribute.Unlimited)> _
     Public Property ADRelativeID() As String
         Get
             Return _ADRelativeID
@@ -41,7 +41,7 @@ Public Class OrganizationalUnit
     End Property
 
 
-    <Size(-1)> _
+    <Size(SizeAttribute.Unlimited)> _
     Public Property ADCN() As String
         Get
             Return _ADCN
@@ -66,7 +66,7 @@ Public Class OrganizationalUnit
         End Set
     End Property
 
-    <Size(-1)> _
+    <Size(SizeAttribute.Unlimited)> _
     Public Property Guid() As String
         Get
             Return _guid
@@ -86,7 +86,7 @@ Public Class OrganizationalUnit
         End Get
     End Property
 
-    <Size(-1)> _
+    <Size(SizeAttribute.Unlimited)> _
     Public Property Description() As String
         Get
             Return _description
@@ -101,7 +101,7 @@ Public Class OrganizationalUnit
     ''' WhenCreated is held as a string, so sorting or comparing it is textual, not
     ''' chronological.
     ''' </summary>
-    <Size(-1)> _
+    <Size(SizeAttribute.Unlimited)> _
     Public Property WhenCreated() As String
         Get
             Return _whenCreated
@@ -111,7 +111,7 @@ Public Class OrganizationalUnit
         End Set
     End Property
 
-    <Size(-1)> _
+    <Size(SizeAttribute.Unlimited)> _
     Public Property OU() As String
         Get
             Return _oU

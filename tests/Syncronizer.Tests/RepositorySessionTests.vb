@@ -13,7 +13,7 @@ Public Class RepositorySessionTests
         Dim db As String = RepositoryTests.NewDatabase()
         Dim values As New Hashtable
         Assert.True(New Syncronizer.Data.SQLConnection("127.0.0.1", db, False, "sa", "pw", 2).SaveConfiguration(values))
-        ' The folder is made first: WindowsRegistry.BuildRegistryPath builds only one missing level (gaps-001 F8).
+        ' The folder is made first: WindowsRegistry.BuildRegistryPath builds only one missing level.
         Registry.LocalMachine.CreateSubKey(Folder).Close()
         Assert.True(New Syncronizer.Windows.WindowsRegistry().SetRegistryFolderValues(RegistryHive.LocalMachine, Folder, values, True))
         ' Mono writes registry changes to disk a few seconds later; another process reads them now.
