@@ -18,7 +18,7 @@ Public Class ServiceManagementUtilities
 #Region "WIN32_API"
 
     <DllImport("advapi32.dll")> _
-    Private Shared Function OpenSCManager(ByVal lpMachineName As String, ByVal lpSCDB As String, ByVal scParameter As Integer) As IntPtr
+    Private Shared Function OpenSCManager(ByVal lpMachineName As String, ByVal lpSCDB As String, ByVal dwDesiredAccess As Integer) As IntPtr
     End Function
 
     <DllImport("Advapi32.dll")> _
@@ -37,7 +37,7 @@ Public Class ServiceManagementUtilities
     End Function
 
     <DllImport("advapi32.dll", SetLastError:=True)> _
-    Private Shared Function OpenService(ByVal SCHANDLE As IntPtr, ByVal lpSvcName As String, ByVal dwNumServiceArgs As Integer) As IntPtr
+    Private Shared Function OpenService(ByVal SCHANDLE As IntPtr, ByVal lpSvcName As String, ByVal dwDesiredAccess As Integer) As IntPtr
     End Function
 
     <DllImport("advapi32.dll")> _
@@ -185,7 +185,7 @@ Public Class ServiceManagementUtilities
         Catch ex As Exception
             ' Any other exception also leaves the function without a Return, so the result is
             ' 0 as well.
-            If ex.Message.ToString.ToUpper.Contains("NOTFOUND") Then
+            If ex.Message.ToUpper.Contains("NOTFOUND") Then
                 Return Nothing
             End If
 
@@ -226,7 +226,7 @@ Public Class ServiceManagementUtilities
 
             ' Only an empty or whitespace path is replaced; Nothing passes through unchanged.
             ' Service "Sync" logs to "<this assembly's folder>\Sync_ServiceInstall.Log".
-            If Not InstallLogFile Is Nothing AndAlso InstallLogFile.ToString.Trim = "" Then
+            If Not InstallLogFile Is Nothing AndAlso InstallLogFile.Trim = "" Then
                 InstallLogFile = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location) & "\" & Servicename & "_ServiceInstall.Log"
             End If
 
@@ -247,7 +247,7 @@ Public Class ServiceManagementUtilities
             Catch ex As Exception
                 ' An existing service is recognised only by the text of the message and counts
                 ' as success.
-                If Not ex.Message.ToString.ToUpper.Contains("SPECIFIED SERVICE ALREADY") Then
+                If Not ex.Message.ToUpper.Contains("SPECIFIED SERVICE ALREADY") Then
                     NTServiceInstall = False
                     Throw ex
                 End If
@@ -264,7 +264,7 @@ Public Class ServiceManagementUtilities
             Dim ServiceProcessInstall As New ServiceProcessInstaller()
             ServiceInstall.ServiceName = Servicename
 
-            If (Not InstallLogFile Is Nothing) AndAlso (InstallLogFile.ToString().Trim() = "") Then
+            If (Not InstallLogFile Is Nothing) AndAlso (InstallLogFile.Trim() = "") Then
                 InstallLogFile = System.IO.Path.GetDirectoryName _
                          (System.Reflection.Assembly.GetExecutingAssembly().Location) _
                          & "\" & Servicename & "_ServiceInstall_Log"
@@ -280,7 +280,7 @@ Public Class ServiceManagementUtilities
             Catch ex As Exception
                 ' Only a service the manager does not know falls back to deleting a leftover
                 ' registry key, and counts as success; any other failure reaches the caller.
-                If Not ex.Message.ToString.ToUpper.Contains("SPECIFIED SERVICE DOES NOT EXIST") Then Throw ex
+                If Not ex.Message.ToUpper.Contains("SPECIFIED SERVICE DOES NOT EXIST") Then Throw ex
                 Dim reg As New WindowsRegistry()
                 reg.DeleteKey(Microsoft.Win32.RegistryHive.LocalMachine, _
                               "SYSTEM\CurrentControlSet\Services\" & Servicename)

@@ -6,8 +6,8 @@
  * setting SYNC_SERVICES_DIR: "<name>.service" (lower case) holds ServiceName, DisplayName,
  * ImagePath, Type, Start and ErrorControl; StartService starts the service's program (an .exe
  * under mono-service, with its lock file "<name>.lock" in the same folder; anything else
- * directly) and adds a "Started=<pid>" line. Handles are small numbers, as the callers read
- * them with IntPtr.ToInt32. */
+ * directly) and adds a "Started=<pid>" line. Handles are small nonzero numbers; 0 means
+ * failure. */
 #define _GNU_SOURCE
 #include <ctype.h>
 #include <errno.h>

@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Runtime.InteropServices
 Imports Syncronizer.Windows
 
-' The directory jobs against the AD stand-in (stubs/ad) that .ci/run starts: domain example.com, process account
+' The directory utilities against the AD stand-in (stubs/ad) that .ci/run starts: domain example.com, process account
 ' EXAMPLE\Administrator (SYNC_AD_USER).
 Public Class ActiveDirectoryTests
 

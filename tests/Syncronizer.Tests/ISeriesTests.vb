@@ -2,7 +2,7 @@ Imports System.Data.Odbc
 Imports Syncronizer.Data
 Imports Syncronizer.Target
 
-' IBM i jobs against the stand-in in stubs/iseries (started by .ci/run; settings SYNC_ISERIES_*).
+' iSeriesConnection, iSeriesUser and RVIUser against the stand-in in stubs/iseries (started by .ci/run; settings SYNC_ISERIES_*).
 Public Class ISeriesTests
 
     Private Shared ReadOnly Host As String = Environment.GetEnvironmentVariable("SYNC_ISERIES_HOST")

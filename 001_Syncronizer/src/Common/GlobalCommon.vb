@@ -252,17 +252,12 @@ Public Class DateTimeUtilites
 
     Public Function DateToWeekNumber(ByVal InputDate As Date) As String
 
-        Dim returnVal As String = Nothing
-
         Dim calendar As Globalization.Calendar
         Dim en As Globalization.CultureInfo = New Globalization.CultureInfo("en-US")
         calendar = en.Calendar
-        Dim dateFormat As Globalization.CalendarWeekRule = en.DateTimeFormat.CalendarWeekRule
+        Dim weekRule As Globalization.CalendarWeekRule = en.DateTimeFormat.CalendarWeekRule
         Dim firstDayOfWeek As DayOfWeek = en.DateTimeFormat.FirstDayOfWeek
-        returnVal = calendar.GetWeekOfYear(InputDate, dateFormat, firstDayOfWeek).ToString()
-
-        returnVal = returnVal
-        Return returnVal
+        Return calendar.GetWeekOfYear(InputDate, weekRule, firstDayOfWeek).ToString()
 
     End Function
 

@@ -13,7 +13,7 @@ Public Class SQLConnection
     Private Const DefaultSQLConnectionStringCatalog As String = "Initial Catalog={0};"
     Private Const DefaultSQLConnectionStringUnTrusted As String = "User={0};Password={1};"
     Private Const DefaultSQLConnectionStringUnTrustedForDisplay As String = "UserID={0};Password=*********;"
-    Private Const DefaultSQLUnTrustedConnectionString As String = "Integrated Security=SSPI;"
+    Private Const DefaultSQLTrustedConnectionString As String = "Integrated Security=SSPI;"
     Private ConnectionStringForDisplay As String = String.Empty
     Private Const EncryptionKey = "ENCRYPTION_KEY_PLACEHOLDER"
 
@@ -212,11 +212,10 @@ Public Class SQLConnection
                 Configuration.Add("SQLDBUserID", _SQLDBUserID)
             End If
 
-            Dim mencrypter As New Encryptor
             If Configuration.ContainsKey("SQLDBPassword") Then
-                Configuration("SQLDBPassword") = mencrypter.Encrypt(_SQLDBPassword, EncryptionKey)
+                Configuration("SQLDBPassword") = Encryptor.Encrypt(_SQLDBPassword, EncryptionKey)
             Else
-                Configuration.Add("SQLDBPassword", mencrypter.Encrypt(_SQLDBPassword, EncryptionKey))
+                Configuration.Add("SQLDBPassword", Encryptor.Encrypt(_SQLDBPassword, EncryptionKey))
             End If
 
             If Configuration.ContainsKey("SQLDBConnectionRetry") Then
@@ -320,13 +319,10 @@ Public Class SQLConnection
             End If
 
             If Config.ContainsKey("SQLDBPassword") Then
-                Dim mendecrypter As New Encryptor
                 Try
-                    _SQLDBPassword = mendecrypter.Decrypt(Config("SQLDBPassword").ToString, EncryptionKey)
+                    _SQLDBPassword = Encryptor.Decrypt(Config("SQLDBPassword").ToString, EncryptionKey)
                 Catch ex As Exception
                     _SQLDBPassword = (Config("SQLDBPassword").ToString)
-                Finally
-                    mendecrypter = Nothing
                 End Try
             End If
 
@@ -570,7 +566,7 @@ Public Class SQLConnection
 
         If _SQLDBUseDefaultCredentials Then
             _ConnectionString = _ConnectionString & _
-            DefaultSQLUnTrustedConnectionString
+            DefaultSQLTrustedConnectionString
             ConnectionStringForDisplay = _ConnectionString
         Else
             ConnectionStringForDisplay = _ConnectionString & _

@@ -422,7 +422,6 @@ Public Class iSeriesConnection
                 Config.Add("iSeriesUser", _ISeriesUser)
             End If
             '---Handle encryption
-            Dim enc As New Encryptor()
             Try
                 ' A password that is blank after trimming counts as empty.
                 If _ISeriesPassword.Trim > String.Empty Then
@@ -442,8 +441,6 @@ Public Class iSeriesConnection
                 ' An encryption failure does not stop the remaining settings from being saved, but
                 ' the method then returns False.
                 blnResult = False
-            Finally
-                enc = Nothing
             End Try
 
             If Config.ContainsKey("iSeriesLibrary") Then
@@ -517,7 +514,6 @@ Public Class iSeriesConnection
             If Config.ContainsKey("iSeriesUser") Then _ISeriesUser = Config("iSeriesUser").ToString()
             If Config.ContainsKey("iSeriesLibrary") Then _ISeriesLibrary = Config("iSeriesLibrary").ToString()
             If Config.ContainsKey("iSeriesPassword") Then
-                Dim enc As New Encryptor()
                 Try
                     _ISeriesPassword = Encryptor.Decrypt(Config("iSeriesPassword").ToString(), EncryptionKey)
                 Catch ex As Exception

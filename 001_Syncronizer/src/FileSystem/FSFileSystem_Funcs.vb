@@ -67,7 +67,7 @@ Partial Public Class FSFileSystem
         ' afterwards.
         If Not _FSInitialDirectory.Exists Then
             _FSExceptionDirectories.Add(_FSInitialDirectory.FullName & " does not exist")
-            Throw New System.IO.DirectoryNotFoundException("No directory found under " & _FSInitialDirectory.FullName.ToString)
+            Throw New System.IO.DirectoryNotFoundException("No directory found under " & _FSInitialDirectory.FullName)
         End If
 
         FSGetFileFolderSearch(_FSInitialDirectory)

@@ -158,10 +158,10 @@ Namespace ServicesFramework
             End If
 
 
-            If CInt(_ts.Level) >= CInt(TraceLevel.Info) Then
+            If _ts.Level >= TraceLevel.Info Then
                 ' Only Verbose writes anything; a switch at Info passes the outer test but
                 ' produces no line.
-                If CInt(_ts.Level) >= CInt(TraceLevel.Verbose) Then
+                If _ts.Level >= TraceLevel.Verbose Then
 
                     Spaces = Trace.IndentLevel
                     Trace.IndentLevel = 0
@@ -175,8 +175,7 @@ Namespace ServicesFramework
                         message = "" & currentMethod & "()-> " & message
                     End If
                     If showdate Then
-                        Dim d As DateTime = DateTime.Now
-                        message = d.ToString("MM/dd HH:mm:ss ") & Space(Spaces) & message
+                        message = DateTime.Now.ToString("MM/dd HH:mm:ss ") & Space(Spaces) & message
                     End If
                     Trace.WriteLine(message)
                     Trace.IndentLevel = Spaces
