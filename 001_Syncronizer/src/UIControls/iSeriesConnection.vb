@@ -134,7 +134,7 @@ Public Class iSeriesConnection : Inherits XtraUserControl
 
     End Function
 
-    Private Sub DBCConnectionSQL_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub iSeriesConnection_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         txtdefaultlibrary.Visible = True
         lblDefaultDatabase.Visible = True
         ckOverrideDefaultLibrary.Visible = True
@@ -230,7 +230,7 @@ Public Class iSeriesConnection : Inherits XtraUserControl
         End If
     End Function
 
-    Private Sub txtDefaultDatabase_Modified(sender As Object, e As EventArgs) Handles txtdefaultlibrary.Modified
+    Private Sub txtdefaultlibrary_Modified(sender As Object, e As EventArgs) Handles txtdefaultlibrary.Modified
         Me.IsModified = True
     End Sub
 

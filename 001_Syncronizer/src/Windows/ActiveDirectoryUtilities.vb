@@ -376,11 +376,11 @@ Public Class ActiveDirectoryUtilities
         Return BitConverter.ToUInt32(sid, sid.Length - 4).ToString
     End Function
 
-    Public Function GetGroupRID(ByVal UserDirectoryEntry As DirectoryEntry) As String
-        Return GetUserRID(UserDirectoryEntry)
+    Public Function GetGroupRID(ByVal GroupDirectoryEntry As DirectoryEntry) As String
+        Return GetUserRID(GroupDirectoryEntry)
     End Function
 
-    Public Function GetContactRID(ByVal UserDirectoryEntry As DirectoryEntry) As String
+    Public Function GetContactRID(ByVal ContactDirectoryEntry As DirectoryEntry) As String
         Return "0000"
     End Function
 
@@ -463,8 +463,7 @@ Public Class ActiveDirectoryUtilities
             Dim colMembers As Object = adGroup.Invoke("Members", Nothing)
             For Each objMember As Object In colMembers
                 Dim subMember As New DirectoryEntry(objMember)
-                Dim nameString As String = subMember.Name
-                If nameString <> deUser.Name Then
+                If subMember.Name <> deUser.Name Then
                     resultFound = False
                 Else
                     resultFound = True
@@ -553,7 +552,7 @@ Public Class ActiveDirectoryUtilities
 
         '// UF_ACCOUNTDISABLE 0x0002
         Dim val As Integer = de.Properties("userAccountControl").Value
-        de.Properties("userAccountControl").Value = val And Not &H2
+        de.Properties("userAccountControl").Value = val And Not ADAccountOptions.UF_ACCOUNTDISABLE
         de.CommitChanges()
     End Sub
 
@@ -592,7 +591,7 @@ Public Class ActiveDirectoryUtilities
             Dim exp As Integer = deUser.Properties("userAccountControl").Value
             ' Sets UF_ACCOUNTDISABLE, so 512 becomes 514. If no account matches, nothing is
             ' changed and no error is raised.
-            deUser.Properties("userAccountControl").Value = exp Or &H2
+            deUser.Properties("userAccountControl").Value = exp Or ADAccountOptions.UF_ACCOUNTDISABLE
             deUser.Properties("msExchHideFromAddressLists").Value = "TRUE"
             deUser.CommitChanges()
             deUser.Close()
@@ -735,7 +734,7 @@ Public Class ActiveDirectoryUtilities
             propertycount = results.Properties("memberOf").Count
             Dim dn As String
             Dim equalsindex, commaindex As Integer
-            For propertycounter As Integer = 0 To CInt(propertycount - 1)
+            For propertycounter As Integer = 0 To propertycount - 1
                 dn = CStr(results.Properties("memberOf")(propertycounter))
                 ' For "CN=Sales,OU=Groups,DC=corp", equalsindex is 2 and commaindex is 8, so
                 ' Substring(3, 5) returns "Sales". Only the first RDN value is kept.
@@ -755,7 +754,7 @@ Public Class ActiveDirectoryUtilities
             If ex.GetType Is GetType(System.NullReferenceException) Then
                 MessageBox.Show("does not have a group", "No groups listed", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Else
-                MessageBox.Show(ex.Message.ToString, "Search Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(ex.Message, "Search Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         End Try
         Return cReturn
@@ -1016,8 +1015,8 @@ Public Class ActiveDirectoryUtilities
         Return arrReturn
     End Function
 
-    Public Function GetContactGroups(ByVal UserDirectoryEntry As DirectoryEntry) As String()
-        Dim members As System.DirectoryServices.PropertyValueCollection = GetProperty(UserDirectoryEntry, "memberOf", "")
+    Public Function GetContactGroups(ByVal ContactDirectoryEntry As DirectoryEntry) As String()
+        Dim members As System.DirectoryServices.PropertyValueCollection = GetProperty(ContactDirectoryEntry, "memberOf", "")
         If (members Is Nothing) Then Return Nothing
         Dim arrReturn(members.Count - 1) As String
         Dim index As Integer = -1
@@ -1029,8 +1028,7 @@ Public Class ActiveDirectoryUtilities
     End Function
 
     Public Function GetUserGroups(ByVal UserDirectoryEntry As DirectoryEntry, ByVal x As String) As System.DirectoryServices.PropertyValueCollection
-        Dim members As System.DirectoryServices.PropertyValueCollection = GetProperty(UserDirectoryEntry, "memberOf", "")
-        Return members
+        Return GetProperty(UserDirectoryEntry, "memberOf", "")
     End Function
 
     Public Function GetUser(ByVal UserName As String) As DirectoryEntry
@@ -1212,7 +1210,7 @@ Public Class ActiveDirectoryUtilities
     End Function
 
     Public Function ParseLDAPObjectContextForDN(ByVal ObjectContext As String) As String
-        If ObjectContext.ToUpper.Trim.ToString.Contains("LDAP://") Then
+        If ObjectContext.ToUpper.Trim.Contains("LDAP://") Then
             ObjectContext = System.Text.RegularExpressions.Regex.Match(ObjectContext, "(CN|OU|DC)=.*", System.Text.RegularExpressions.RegexOptions.IgnoreCase).Value
         End If
         Return ObjectContext
@@ -1263,43 +1261,34 @@ Public Class ActiveDirectoryUtilities
     End Function
 
     Private Function GetDirectoryObject() As DirectoryEntry
-        Dim oDE As DirectoryEntry
-        oDE = New DirectoryEntry(ADFullPath, _
+        Return New DirectoryEntry(ADFullPath, _
             ADAdminUser, _
             ADAdminPassword, _
             DirectoryServices.AuthenticationTypes.Secure)
-        Return oDE
     End Function
 
     Private Function GetDirectoryObject(ByVal UserName As String, ByVal Password As String) As DirectoryEntry
-        Dim oDE As DirectoryEntry
-        oDE = New DirectoryEntry(ADFullPath, _
+        Return New DirectoryEntry(ADFullPath, _
             UserName, _
             Password, _
             DirectoryServices.AuthenticationTypes.Secure)
-        Return oDE
     End Function
 
     Private Function GetDirectoryObject(ByVal DomainReference As String) As DirectoryEntry
-        Dim oDE As DirectoryEntry
-        oDE = New DirectoryEntry(DomainReference, _
+        Return New DirectoryEntry(DomainReference, _
             ADAdminUser, _
             ADAdminPassword, _
             DirectoryServices.AuthenticationTypes.Secure)
-        Return oDE
 
     End Function
 
     Private Function GetDirectoryObject(ByVal DomainReference As String, ByVal UserName As String, ByVal Password As String) As DirectoryEntry
-        Dim oDE As DirectoryEntry
-
         ' DomainReference is appended to ADFullPath, while the overload with a single string uses
         ' it as the whole path.
-        oDE = New DirectoryEntry(_AdFullPath + DomainReference, _
+        Return New DirectoryEntry(_AdFullPath + DomainReference, _
                 UserName, _
                 Password, _
                 DirectoryServices.AuthenticationTypes.Secure)
-        Return oDE
     End Function
 
     Public Function GetLDAPDomain(Optional ByVal ADContextDN As String = Nothing) As String
@@ -1307,7 +1296,7 @@ Public Class ActiveDirectoryUtilities
         Try
             If ADContextDN Is Nothing Then ADContextDN = ADServer
             If ADContextDN Is Nothing Then ADContextDN = GetCurrentDomainDN()
-            If ADContextDN.ToUpper.Trim.ToString.Contains("LDAP://") Then
+            If ADContextDN.ToUpper.Trim.Contains("LDAP://") Then
                 ADContextDN = ADContextDN.Substring(ADContextDN.ToUpper.IndexOf("DC="))
             End If
             Dim tArray() As String = ADContextDN.Split(","c)
@@ -1327,7 +1316,7 @@ Public Class ActiveDirectoryUtilities
         Dim sb As New System.Text.StringBuilder
         If ADContextDN Is Nothing Then ADContextDN = ADServer
         If ADContextDN Is Nothing Then ADContextDN = GetCurrentDomainDN()
-        If ADContextDN.ToUpper.Trim.ToString.Contains("LDAP://") Then
+        If ADContextDN.ToUpper.Trim.Contains("LDAP://") Then
             ADContextDN = ADContextDN.Substring(ADContextDN.ToUpper.IndexOf("DC="))
         End If
         Dim tArray() As String = ADContextDN.Split(","c)
@@ -1346,7 +1335,7 @@ Public Class ActiveDirectoryUtilities
         Dim sb As New System.Text.StringBuilder
         If ADCN Is Nothing Then ADCN = ADServer
         If ADCN Is Nothing Then ADCN = GetCurrentDomainDN()
-        If ADCN.ToUpper.Trim.ToString.Contains("LDAP://") Then
+        If ADCN.ToUpper.Trim.Contains("LDAP://") Then
             ADCN = ADCN.Substring(ADCN.ToUpper.IndexOf("OU="))
         End If
         Dim tArray() As String = ADCN.Split(","c)

@@ -49,7 +49,6 @@ Public Class EventLogUtilities
         ' AppName is used as the event source and Machine as the target computer, where "." means
         ' the local machine.
         Dim SLog As New EventLog(_EventViewerLog, _Machine, _AppName)
-        Dim rawData As Byte() = {0}
         Try
             SLog.WriteEntry(SlogText, Severity, EventID, CShort(0))
         Catch ex As Exception

@@ -44,7 +44,6 @@ Public Class PerformanceMonitor
             ' so far.
             PerformanceCounterCategory.Create(Category, Description, PerformanceCounterCategoryType.SingleInstance, Counters)
         Catch ex As Exception
-            Dim Err As String = ex.Message()
         End Try
     End Sub
 
@@ -58,7 +57,6 @@ Public Class PerformanceMonitor
     ''' <param name="Name">The tag of the performance counter you are recording the timestamp to.</param>
     ''' <param name="Category">The category counter to record the timestamp to.</param>
     Public Sub WriteTimeToCounter(ByVal Name As String, ByVal Category As String)
-        Dim Counter As New CounterCreationData
         ' A missing category is registered here with Name and the definitions queued before it.
         If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name) : CreateCategory(Category, Category, PerformanceCounterCategoryType.SingleInstance)
         perfCounter = New PerformanceCounter(Category, Name, False)
@@ -76,7 +74,6 @@ Public Class PerformanceMonitor
     End Sub
 
     Public Sub IncrementCounter(ByVal Name As String, ByVal Category As String)
-        Dim Counter As New CounterCreationData
         If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name) : CreateCategory(Category, Category, PerformanceCounterCategoryType.SingleInstance)
         perfCounter = New PerformanceCounter(Category, Name, False)
         Try
@@ -88,7 +85,6 @@ Public Class PerformanceMonitor
     End Sub
 
     Public Sub IncrementCounter(ByVal Name As String, ByVal Category As String, ByVal IncrementBy As Long)
-        Dim Counter As New CounterCreationData
         If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name) : CreateCategory(Category, Category, PerformanceCounterCategoryType.SingleInstance)
         perfCounter = New PerformanceCounter(Category, Name, False)
         Try
@@ -101,7 +97,6 @@ Public Class PerformanceMonitor
 
     Public Sub OverwriteCounter(ByVal Name As String, ByVal Category As String, ByVal CounterValue As Long)
         Try
-            Dim Counter As New CounterCreationData
             If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name) : CreateCategory(Category, Category, PerformanceCounterCategoryType.SingleInstance)
             perfCounter = New PerformanceCounter(Category, Name, False)
             ' Any failure is swallowed and the counter keeps its old value.
@@ -111,7 +106,6 @@ Public Class PerformanceMonitor
     End Sub
 
     Public Sub SetTimestamp(ByVal Name As String, ByVal Category As String)
-        Dim Counter As New CounterCreationData
         If Not PerformanceCounterCategory.Exists(Category) Then CreateCounter(Name) : CreateCategory(Category, Category, PerformanceCounterCategoryType.SingleInstance)
         perfCounter = New PerformanceCounter(Category, Name, False)
         ' This stores Stopwatch ticks, not DateTime ticks. Divide differences by

@@ -94,8 +94,8 @@ Public Class WindowsRegistry
     ''' </summary>
     ''' <param name="RegistryKeyPath">The Registry key path formatted like Software\Company\Maintenance Tasks\Heartbeat.</param>
     ''' <param name="RegistryKey">The Registry key name to value. This is the Name value in the pair, like ProcessFromTime</param>
-    Public Function GetRegistryKeyMultiSZ(ByVal registryHave As RegistryHive, ByVal RegistryKeyPath As String, ByVal RegistryKey As String) As String()
-        Return GetRegistryValue(registryHave, RegistryKeyPath, RegistryKey)
+    Public Function GetRegistryKeyMultiSZ(ByVal Hive As RegistryHive, ByVal RegistryKeyPath As String, ByVal RegistryKey As String) As String()
+        Return GetRegistryValue(Hive, RegistryKeyPath, RegistryKey)
     End Function
 
     ''' <summary>
@@ -210,14 +210,12 @@ Public Class WindowsRegistry
     ''' <returns>Registry path stored in a RegistryKey object</returns>
     Public Function GetRegistryPath(ByVal Hive As Microsoft.Win32.RegistryHive, ByVal RegistryKeyPath As String, ByVal ReadWrite As Boolean) As Microsoft.Win32.RegistryKey
         Dim regHive As Microsoft.Win32.RegistryKey
-        Dim reg As Microsoft.Win32.RegistryKey = Nothing
 
         regHive = GetHive(Hive)
         Try
             ' A missing path returns Nothing without an exception, so _LastException is set only
             ' for real errors. The caller must close a returned key.
-            reg = regHive.OpenSubKey(NormalizeRegKey(RegistryKeyPath), ReadWrite)
-            Return reg
+            Return regHive.OpenSubKey(NormalizeRegKey(RegistryKeyPath), ReadWrite)
         Catch ex As Exception
             _LastException = ex
             Return Nothing
@@ -347,8 +345,8 @@ Public Class WindowsRegistry
     ''' </summary>
     ''' <param name="RegistryValue">The value to store in the registry</param>
     ''' <returns>Boolean result. True if successful, False if it fails.</returns>
-    Public Function SetRegistryKeyMultiSZ(ByVal registryHave As RegistryHive, ByVal RegistryKeyPath As String, ByVal RegistryKey As String, ByVal registryvalue As Object) As Boolean
-        Return SetRegistryValue(registryHave, RegistryKeyPath, RegistryKey, registryvalue, RegistryValueKind.Unknown)
+    Public Function SetRegistryKeyMultiSZ(ByVal Hive As RegistryHive, ByVal RegistryKeyPath As String, ByVal RegistryKey As String, ByVal registryvalue As Object) As Boolean
+        Return SetRegistryValue(Hive, RegistryKeyPath, RegistryKey, registryvalue, RegistryValueKind.Unknown)
     End Function
 
     ''' <summary>
@@ -560,28 +558,27 @@ Public Class WindowsRegistry
     ''' For example, Software\Company would retrieve values stored directly in the Company key</param>
     ''' <returns>Hashtable of name/value pairs</returns>
     Public Function GetRegistryFolderValues(ByVal Hive As Microsoft.Win32.RegistryHive, ByVal RegistryKeyPath As String) As Hashtable
-        Dim reg As Microsoft.Win32.RegistryKey = GetHive(Hive)
-        Dim regHive As Microsoft.Win32.RegistryKey = Nothing
+        Dim regHive As Microsoft.Win32.RegistryKey = GetHive(Hive)
+        Dim reg As Microsoft.Win32.RegistryKey = Nothing
         Dim hash As New Hashtable
         Dim values() As String
         Try
             ' The key is opened writable even though it is only read, so the caller needs write
             ' access. Without it the call returns Nothing, with the error in GetLastException.
-            regHive = reg.OpenSubKey(NormalizeRegKey(RegistryKeyPath), True)
+            reg = regHive.OpenSubKey(NormalizeRegKey(RegistryKeyPath), True)
         Catch ex As Exception
             _LastException = ex
             Return Nothing
         End Try
 
-        If regHive Is Nothing Then
+        If reg Is Nothing Then
             Return Nothing
         Else
             ' The unnamed default value, when set, appears under the key "". Each value keeps the
             ' type GetValue gives it, such as String, String() or Integer.
-            values = regHive.GetValueNames()
+            values = reg.GetValueNames()
             For Each str As String In values
-                Dim o As Object = regHive.GetValue(str)
-                hash.Add(str, o)
+                hash.Add(str, reg.GetValue(str))
             Next
             Return hash
         End If
@@ -629,16 +626,16 @@ Public Class WindowsRegistry
         ' not used.
         If BuildPath Then BuildRegistryPath(Hive, RegistryKeyPath)
 
-        Dim reg As Microsoft.Win32.RegistryKey = GetHive(Hive)
-        Dim regHive As Microsoft.Win32.RegistryKey = Nothing
+        Dim regHive As Microsoft.Win32.RegistryKey = GetHive(Hive)
+        Dim reg As Microsoft.Win32.RegistryKey = Nothing
         Try
-            regHive = reg.OpenSubKey(NormalizeRegKey(RegistryKeyPath), True)
+            reg = regHive.OpenSubKey(NormalizeRegKey(RegistryKeyPath), True)
         Catch ex As Exception
             _LastException = ex
             Return False
         End Try
 
-        If regHive Is Nothing Then
+        If reg Is Nothing Then
             Return False
         Else
             ' Hashtable order is unspecified, so when a write fails, which values were already
@@ -648,7 +645,7 @@ Public Class WindowsRegistry
                     ' No kind is passed, so SetValue chooses from the type: String as String,
                     ' Integer as DWord, String() as MultiString. The first failure returns False,
                     ' and values written before it stay written.
-                    regHive.SetValue(Key, Configuration.Item(Key))
+                    reg.SetValue(Key, Configuration.Item(Key))
                 Catch ex As Exception
                     _LastException = ex
                     Return False

@@ -572,9 +572,8 @@ Public Class WindowsShellex
 
     ''' <summary>
     ''' Adds or removes a GUID in adminPropertyPages on CN=&lt;type&gt;-Display under CN=409, the
-    ''' English (US) display-specifier container. Other locale containers are not touched. The
-    ''' result is True whenever the entry can be read. Commit failures during install are visible
-    ''' only through _LastException.
+    ''' English (US) display-specifier container. Other locale containers are not touched. A failed
+    ''' write during install returns False, with the cause in _LastException.
     ''' </summary>
     Public Function ADInstallShellPropertyPage(ByVal AdobjectType As ADObjectTypes, ByVal Guid As System.Guid, ByVal Install As Boolean) As Boolean
         Dim ADConfigDirectoryEntry As System.DirectoryServices.DirectoryEntry
@@ -859,8 +858,7 @@ Public Class WindowsShellex
         Dim strPropertySheetName As String
 
         Dim Admpropsheets As PropertyValueCollection
-        Dim strADminPropertyPages As PropertyValueCollection
-        Dim isSharexInstalled As Boolean
+        Dim isInstalled As Boolean
 
         Dim utils As New ActiveDirectoryUtilities
         ADConfigDirectoryEntry = Nothing
@@ -877,9 +875,9 @@ Public Class WindowsShellex
             Dim wWWHomePage As String
             wWWHomePage = utils.GetProperty(ADConfigDirectoryEntry, "wWWHomePage")
             If wWWHomePage Is Nothing OrElse wWWHomePage.Trim = String.Empty Then
-                isSharexInstalled = False
+                isInstalled = False
             Else
-                isSharexInstalled = True
+                isInstalled = True
             End If
         Catch ex As Exception
             _LastException = ex
@@ -890,7 +888,7 @@ Public Class WindowsShellex
         ' property page list is read.
         If AdObjectType = ADObjectTypes.SQLServerConnection Then
             utils = Nothing
-            Return isSharexInstalled
+            Return isInstalled
         End If
 
         strPropertySheetName = Nothing
@@ -905,17 +903,16 @@ Public Class WindowsShellex
 
         Admpropsheets = utils.GetProperty(ADConfigDirectoryEntry, "adminPropertyPages", "")
 
-        strADminPropertyPages = Admpropsheets
-        isSharexInstalled = False
+        isInstalled = False
 
         Dim ppValue As String
 
         ' An exception while testing an entry, such as a Nothing value, is swallowed and the scan
         ' moves on to the next entry.
-        For Each ppValue In strADminPropertyPages
+        For Each ppValue In Admpropsheets
             Try
                 If ppValue.Contains(guid.ToString) Then
-                    isSharexInstalled = True
+                    isInstalled = True
                     Exit For
                 End If
             Catch
@@ -924,7 +921,7 @@ Public Class WindowsShellex
 
         utils = Nothing
 
-        Return isSharexInstalled
+        Return isInstalled
     End Function
 
     ''' <summary>
@@ -1041,9 +1038,6 @@ Public Class WindowsShellex
 
         Dim source As String
         Dim FSFS As Syncronizer.FileSystem.FSFileSystem
-
-        Dim WinSystemDirectory As String
-        WinSystemDirectory = Environment.SystemDirectory
 
         Dim fName As String
         Dim filetoregasm As String
