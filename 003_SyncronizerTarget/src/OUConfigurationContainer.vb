@@ -57,11 +57,9 @@ Public Class OUConfigurationContainer
                 _lInstance.SqlPassword = SQLDBPassword
                 _lInstance.OUDN = _OUName
                 _lInstance.OUGuid = _OUGuid
-                Dim name As String
                 For Each kvp As KeyValuePair(Of String, Object) In ply.Metadata
                     ' The metadata key whose value is TargetType becomes the tab title.
                     If kvp.Value = "TargetType" Then
-                        name = kvp.Key
                         tabAnalyzer.TabPages.Add(kvp.Key)
                     End If
                 Next
@@ -90,11 +88,11 @@ Public Class OUConfigurationContainer
             Dim key As Byte() = Reflection.Assembly.GetExecutingAssembly.GetName().GetPublicKey()
             Dim catalog As New AggregateCatalog
             catalog.Catalogs.Add(New AssemblyCatalog(Reflection.Assembly.GetExecutingAssembly))
-            Dim dirCatalog As New DirectoryInfo(System.Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\Identity Syncronizer\plugins\")
+            Dim pluginsFolder As New DirectoryInfo(System.Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) & "\Identity Syncronizer\plugins\")
             ' Only Syncronizer.Target.*.dll files in the plug-ins folder are loaded, besides this
             ' assembly's own exports. Without the folder only those exports are composed.
-            If dirCatalog.Exists Then
-                For Each fInfo As FileInfo In dirCatalog.GetFiles("Syncronizer.Target.*.dll")
+            If pluginsFolder.Exists Then
+                For Each fInfo As FileInfo In pluginsFolder.GetFiles("Syncronizer.Target.*.dll")
                     assemb = Assembly.LoadFile(fInfo.FullName)
                     Dim publicKey As Byte() = assemb.GetName.GetPublicKey()
                     catalog.Catalogs.Add(New AssemblyCatalog(assemb))

@@ -22,7 +22,6 @@ Public Class PluginiSeries
     Private _Transaction As Repository.Transaction
     Private _User As Repository.User
     Private _Id As String
-    Private _UserExists As Boolean
 
     Public ReadOnly Property MaxObjectLength As Integer
         Get
@@ -228,16 +227,15 @@ Public Class PluginiSeries
 
             Dim targetsuccess As Boolean
             Dim pendingUpdates As New TargetType
-            Dim ssessionSuccess As Boolean
-            Dim target As Boolean
-            Dim iSeriesPassword As Boolean
+            Dim updateResult As Boolean
+            Dim createResult As Boolean
             Dim updateTime As Date = Date.Now
             ' Profile names are cut to the first 10 characters of the directory ID, e.g.
             ' "JSMITHADMIN1" becomes "JSMITHADMI". Passwords are still decrypted with the full
             ' directory ID as key, not the shortened name.
-            If _User.ID.Trim.Length > 10 Then
+            If _User.ID.Trim.Length > MaxObjectLength Then
                 r.TraceWrite("Active Directory user exceeded iSeries name length.  Truncation will occur.")
-                _Id = _User.ID.Substring(0, 10)
+                _Id = _User.ID.Substring(0, MaxObjectLength)
             Else
                 _Id = _User.ID
             End If
@@ -359,7 +357,7 @@ Public Class PluginiSeries
                             If Enable() Then
 
                                 ' Set flag
-                                target = True
+                                updateResult = True
                             End If
 
                             ' Otherwise disable
@@ -368,7 +366,7 @@ Public Class PluginiSeries
                             If Disable() Then
 
                                 ' Set flag
-                                target = True
+                                updateResult = True
                             End If
                         End If
 
@@ -377,19 +375,19 @@ Public Class PluginiSeries
                         ' Ensure the password is provided
                         If Not ISeriesSync(User) AndAlso User.ManualPassword IsNot Nothing AndAlso Not User.ManualPassword.Trim() = String.Empty Then
                             r.TraceWrite(String.Format("Manual password specified for user {0} on iSeries Server", User.ID))
-                            target = ChangePassword(Cryptography.Encryptor.Decrypt(_User.ManualPassword, _User.ID))
+                            updateResult = ChangePassword(Cryptography.Encryptor.Decrypt(_User.ManualPassword, _User.ID))
                         Else
 
                             If ISeriesSync(_User) AndAlso _User.Password IsNot Nothing AndAlso Not _User.Password.Trim() = String.Empty Then
                                 r.TraceWrite(String.Format("Changing password for user {0} on iSeries Server", _User.ID))
-                                target = ChangePassword(Cryptography.Encryptor.Decrypt(_User.Password, _User.ID))
+                                updateResult = ChangePassword(Cryptography.Encryptor.Decrypt(_User.Password, _User.ID))
                             Else
                                 r.TraceWrite("Update transaction arrived without credentials, target password unchanged.")
-                                target = True
+                                updateResult = True
                             End If
                         End If
 
-                        targetsuccess = target
+                        targetsuccess = updateResult
                     ' Deleting clears the user-level iSeries flag, and a profile that is already
                     ' gone counts as success.
                     Case TransactionType.RemoveUser
@@ -412,22 +410,22 @@ Public Class PluginiSeries
 
                             ' Enable the user
                             If Enable() Then
-                                iSeriesPassword = True
+                                createResult = True
                             End If
 
                             ' Ensure the password is provided
                             If Not ISeriesSync(_User) AndAlso _User.ManualPassword IsNot Nothing AndAlso Not _User.ManualPassword.Trim() = String.Empty Then
                                 r.TraceWrite(String.Format("Manual password specified for user {0} on iSeries Server", _User.ID))
-                                iSeriesPassword = ChangePassword(Cryptography.Encryptor.Decrypt(_User.ManualPassword, _User.ID))
+                                createResult = ChangePassword(Cryptography.Encryptor.Decrypt(_User.ManualPassword, _User.ID))
 
                                 ' Otherwise fetch the password from Active Directory
                             Else
                                 If (ISeriesSync(_User) AndAlso _User.Password IsNot Nothing AndAlso Not _User.Password.Trim() = String.Empty) Then
                                     r.TraceWrite(String.Format("Changing password for user {0} on iSeries Server", _User.ID))
-                                    iSeriesPassword = ChangePassword(Cryptography.Encryptor.Decrypt(_User.Password, _User.ID))
+                                    createResult = ChangePassword(Cryptography.Encryptor.Decrypt(_User.Password, _User.ID))
                                 Else
                                     r.TraceWrite("Update transaction arrived without credentials, target password unchanged.")
-                                    iSeriesPassword = True
+                                    createResult = True
 
                                 End If
                             End If
@@ -437,10 +435,10 @@ Public Class PluginiSeries
 
                             ' Disable the user
                             If Disable() Then
-                                iSeriesPassword = True
+                                createResult = True
                             End If
                         End If
-                        targetsuccess = iSeriesPassword
+                        targetsuccess = createResult
                 End Select
             End If
 
@@ -472,10 +470,10 @@ Public Class PluginiSeries
     ''' interval value that is present must be numeric, since CInt throws otherwise.
     ''' </summary>
     Public Function GetIseriesConnection() As iSeriesConnection
-        Dim testCacheExpiration As Integer = 30
-        Dim connectionCacheExpiration As Integer = 14400
+        Dim transactionInterval As Integer = 30
+        Dim synchronizationInterval As Integer = 14400
 
-        Dim UserCacheExpiration As Integer = 30
+        Dim reconciliationInterval As Integer = 30
         Dim slog As New ServiceReporter
         slog.TraceEnter()
         'acquire connection, attempt to connect
@@ -510,9 +508,7 @@ Public Class PluginiSeries
 
         ' The stored service password is decrypted with a fixed key.
         If config.ContainsKey("IseriesPassword") Then
-            Dim enc As New Cryptography.Encryptor()
             iSeriesPassword = Cryptography.Encryptor.Decrypt(config("IseriesPassword").ToString(), "<encryption-key>")
-            enc = Nothing
         Else
             slog.TraceWrite("Identity Syncronizer configuration is invalid - Missing iSeries password")
             Return Nothing
@@ -525,21 +521,21 @@ Public Class PluginiSeries
         End If
 
         If config.ContainsKey("TransactionInterval") Then
-            testCacheExpiration = CInt(config("TransactionInterval"))
+            transactionInterval = CInt(config("TransactionInterval"))
         Else
-            testCacheExpiration = 30
+            transactionInterval = 30
         End If
 
         If config.ContainsKey("SyncronizationInterval") Then
-            connectionCacheExpiration = CInt(config("SyncronizationInterval"))
+            synchronizationInterval = CInt(config("SyncronizationInterval"))
         Else
-            connectionCacheExpiration = 30
+            synchronizationInterval = 30
         End If
 
         If config.ContainsKey("ReconciliationInterval") Then
-            UserCacheExpiration = CInt(config("ReconciliationInterval"))
+            reconciliationInterval = CInt(config("ReconciliationInterval"))
         Else
-            UserCacheExpiration = 30
+            reconciliationInterval = 30
         End If
 
         targetConnection = New iSeriesConnection(iSeriesServer, iSeriesUser, iSeriesPassword)

@@ -57,7 +57,6 @@ Public Class RVIUser
             If Id.Length > MaxObjectLength Then Return False
 
             Dim Reader As System.Data.Odbc.OdbcDataReader
-            Dim result As Boolean = False
             ' Only whether a row is present matters here; no column is read.
             Reader = iSeries.ExecuteSQL(SQL)
             If Reader.HasRows Then
@@ -70,7 +69,7 @@ Public Class RVIUser
             Reader.Close()
             Reader = Nothing
             GC.Collect()
-            Return result
+            Return False
         End Get
     End Property
 
@@ -788,7 +787,7 @@ Public Class RVIUser
         End If
 
         'update the RVWSECPF record
-        Sql = "UPDATE RVWSECPF SET WSVIEW='" + tempwsview.ToString + "', WSCONS='" + tempwscons.ToString + "', WSPROT='" + tempwsprot.ToString + "' WHERE trim(WSUSER)='" + SqlText(Id.ToUpper.Trim) + "' AND trim(WSSYS) = '" + SqlText(system.Trim) + "'"
+        Sql = "UPDATE RVWSECPF SET WSVIEW='" + tempwsview + "', WSCONS='" + tempwscons + "', WSPROT='" + tempwsprot + "' WHERE trim(WSUSER)='" + SqlText(Id.ToUpper.Trim) + "' AND trim(WSSYS) = '" + SqlText(system.Trim) + "'"
         Reader.Close()
         Reader = iSeries.ExecuteSQL(Sql)
         If Reader.RecordsAffected <= 0 Then

@@ -262,8 +262,7 @@ Public Class iSeriesUser
         If Me.Id.Length > MaxObjectLength Then
             Throw New System.ArgumentException("iSeries user names cannot exceed 10 digits.")
         End If
-        Dim bReturn As Boolean = iSeries.ExecuteCommand(cmd)
-        Return bReturn
+        Return iSeries.ExecuteCommand(cmd)
     End Function
 
     Public Function RemoveEimAssoc() As Boolean
@@ -275,8 +274,7 @@ Public Class iSeriesUser
         If Me.Id.Length > MaxObjectLength Then
             Throw New System.ArgumentException("iSeries user names cannot exceed 10 digits.")
         End If
-        Dim bReturn As Boolean = iSeries.ExecuteCommand(cmd)
-        Return bReturn
+        Return iSeries.ExecuteCommand(cmd)
     End Function
 
 End Class

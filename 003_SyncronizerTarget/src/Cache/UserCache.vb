@@ -54,11 +54,10 @@ Public Class UserCache
 
                         r.TraceWrite("Processing existing user " & oData.ID)
 
-                        Dim oEncrypt As New Cryptography.Encryptor()
                         ' An existing password is kept. Only a missing or empty one is taken
                         ' from the host.
                         If oData.Password Is Nothing OrElse oData.Password = String.Empty Then
-                            oData.Password = oEncrypt.Encrypt(.GetString(1).Trim, oData.ID)
+                            oData.Password = Cryptography.Encryptor.Encrypt(.GetString(1).Trim, oData.ID)
                         End If
 
                         ' Every synced user is marked for imaging with the local time of this run.
