@@ -25,13 +25,11 @@ Public Class Tracer
             ' The indent goes in as spaces after the time stamp, so the listener's own indent is
             ' zeroed for this line and restored afterwards.
             Trace.IndentLevel = 0
-            Dim time As DateTime = DateTime.Now
-            Trace.Write(time.ToString("MM/dd HH:mm:ss") + Space(IndentLevel))
+            Trace.Write(DateTime.Now.ToString("MM/dd HH:mm:ss") + Space(IndentLevel))
             ' In VB an empty string also equals Nothing, so an empty message falls back to the
             ' caller's name.
             If message = Nothing Then
-                message = String.Format(" Enter {0}", GetCallingAssembly())
-                Trace.WriteLine(message)
+                Trace.WriteLine(String.Format(" Enter {0}", GetCallingAssembly()))
             Else
                 Trace.WriteLine(String.Format(" Enter {0}", message))
             End If
@@ -57,11 +55,9 @@ Public Class Tracer
             Trace.Unindent()
             Dim IndentLevel As Integer = Trace.IndentLevel
             Trace.IndentLevel = 0
-            Dim time As DateTime = DateTime.Now
-            Trace.Write(time.ToString("MM/dd HH:mm:ss") + Space(IndentLevel))
+            Trace.Write(DateTime.Now.ToString("MM/dd HH:mm:ss") + Space(IndentLevel))
             If message = Nothing Then
-                message = String.Format(" Exit {0}", GetCallingAssembly())
-                Trace.WriteLine(message)
+                Trace.WriteLine(String.Format(" Exit {0}", GetCallingAssembly()))
             Else
                 Trace.WriteLine(String.Format(" Exit {0}", message))
             End If
