@@ -394,12 +394,12 @@ Public Class Form1
 
         util.ADDomainDN = util.GetCurrentDomainDN()
 
-        Dim ou As DirectoryEntry = Nothing
+        Dim de As DirectoryEntry = Nothing
 
         Try
             ' This entry is closed and replaced below. The call only confirms that DisplaySpecifiers
             ' can be reached before the per-sheet lookup.
-            ou = util.GetDirectoryEntry("CN=DisplaySpecifiers," & util.GetConfigurationNamingContext)
+            de = util.GetDirectoryEntry("CN=DisplaySpecifiers," & util.GetConfigurationNamingContext)
 
         Catch ex As Exception
             MsgBox("Exception occurred loading installed components. " & ex.Message)
@@ -410,9 +410,9 @@ Public Class Form1
 
         s = ADGetShellPropertySheetName(AdObjectType)
 
-        ou.Close()
+        de.Close()
         Try
-            ou = util.GetDirectoryEntry("CN=" & s & ",CN=" & code & ",CN=DisplaySpecifiers," & util.GetConfigurationNamingContext)
+            de = util.GetDirectoryEntry("CN=" & s & ",CN=" & code & ",CN=DisplaySpecifiers," & util.GetConfigurationNamingContext)
 
         Catch ex As Exception
             MsgBox("Exception occurred loading installed components. " & ex.Message)
@@ -420,23 +420,21 @@ Public Class Form1
         End Try
 
         Dim pageValues As DirectoryServices.PropertyValueCollection
-        pageValues = util.GetProperty(ou, "adminPropertyPages", "")
+        pageValues = util.GetProperty(de, "adminPropertyPages", "")
 
-        Dim arrit As DirectoryServices.PropertyValueCollection
-        arrit = pageValues
-        Dim val2 As Boolean = False
+        Dim installed As Boolean = False
 
-        For Each el As String In arrit
+        For Each el As String In pageValues
             If el.Contains(shellPageGuid.ToString) Then
-                val2 = True
+                installed = True
                 Exit For
             End If
         Next
 
-        ou.Close()
+        de.Close()
         util = Nothing
 
-        Return val2
+        Return installed
 
     End Function
 

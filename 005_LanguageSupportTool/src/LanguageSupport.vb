@@ -152,7 +152,7 @@ Public Class LanguageSupport
 
         'populate the installed languages
         '------------------------------------------------------------------------
-        Dim installedCount As Integer = 0
+        Dim languageIndex As Integer = 0
         ' Failures are swallowed per language, so a missing locale container only leaves that
         ' language out of the installed list. The message box raised inside the check still
         ' appears before the exception is caught.
@@ -160,16 +160,16 @@ Public Class LanguageSupport
             Try
                 If isActiveDirectoryShellPropertyPageInstalled(ADObjectTypes.User, langCode) Then
                     ' Keys and Values of a Dictionary enumerate in the same order, so
-                    ' installedCount indexes the key that belongs to langCode. Only the user tab
+                    ' languageIndex indexes the key that belongs to langCode. Only the user tab
                     ' is checked, so a language whose group tab alone is present is not listed.
-                    Me.lstInstalledLanguages.Items.Add(codes.Keys.ToList(installedCount))
+                    Me.lstInstalledLanguages.Items.Add(codes.Keys.ToList(languageIndex))
                 End If
             Catch
             End Try
 
             ' The counter is advanced outside the Try so that a failed lookup for one language
             ' does not shift the names of all later ones.
-            installedCount += 1
+            languageIndex += 1
         Next
         ' The lists are filled, so the buttons and lists the designer disabled can be used now.
         For Each c As Control In Controls : c.Enabled = True : Next
@@ -332,11 +332,11 @@ Public Class LanguageSupport
     ''' one object type in one locale container.
     ''' </summary>
     Public Function ADInstallShellPropertyPage(ByVal AdobjectType As ADObjectTypes, ByVal Install As Boolean, ByVal code As String) As Boolean
-        Dim aduti As New Syncronizer.Windows.ActiveDirectoryUtilities
+        Dim util As New Syncronizer.Windows.ActiveDirectoryUtilities
         ' Credentials are read from the text boxes on every call, so edits take effect on the next
         ' add or remove without reloading.
-        aduti.ADAdminUser = txtAdminName.Text
-        aduti.ADAdminPassword = txtAdminPassword.Text
+        util.ADAdminUser = txtAdminName.Text
+        util.ADAdminPassword = txtAdminPassword.Text
 
 
         ' The first call with no domain set stores the current user's domain in the property, and
@@ -344,7 +344,7 @@ Public Class LanguageSupport
         If ActiveDirectoryDomain Is Nothing Then
             ActiveDirectoryDomain = System.Environment.UserDomainName
         End If
-        aduti.ADDomain = ActiveDirectoryDomain
+        util.ADDomain = ActiveDirectoryDomain
 
 
         'Utility function to configure a property page
@@ -354,14 +354,14 @@ Public Class LanguageSupport
         Try
             ' Placeholders are filled out of order, giving for example
             ' CN=user-Display,CN=409,CN=DisplaySpecifiers,<configuration naming context>.
-            de = aduti.GetDirectoryEntry( _
-                String.Format("CN={0},CN={2},CN=DisplaySpecifiers,{1}", sName, aduti.GetConfigurationNamingContext, code))
+            de = util.GetDirectoryEntry( _
+                String.Format("CN={0},CN={2},CN=DisplaySpecifiers,{1}", sName, util.GetConfigurationNamingContext, code))
         Catch de_ex As Exception
             Throw New System.ApplicationException(String.Format("Procedure 2: Unable to access Active Directory. {0}", de_ex.Message))
         End Try
 
         Dim p As System.DirectoryServices.PropertyValueCollection
-        p = aduti.GetProperty(de, "AdminPropertyPages", "")
+        p = util.GetProperty(de, "AdminPropertyPages", "")
         Dim s() As String
         ' The directory returns a single String when the attribute holds one value and an array
         ' when it holds several, so both shapes are normalised into s.
@@ -407,7 +407,7 @@ Public Class LanguageSupport
                 ReDim Preserve s(s.GetUpperBound(0) + 1)
                 s(s.GetUpperBound(0)) = iCount + 1 & ",{" & guid.ToString & "}"
                 p.Value = s
-                aduti.SetProperty(de, "adminPropertyPages", p)
+                util.SetProperty(de, "adminPropertyPages", p)
                 de.CommitChanges()
 
             Catch ex As Exception
@@ -438,7 +438,7 @@ Public Class LanguageSupport
             If bChanged Then
                 s = arr
                 p.Value = s
-                aduti.SetProperty(de, "adminPropertyPages", p)
+                util.SetProperty(de, "adminPropertyPages", p)
                 de.CommitChanges()
             End If
 
@@ -449,18 +449,18 @@ Public Class LanguageSupport
             de = Nothing
         End If
 
-        aduti = Nothing
+        util = Nothing
         Return True
     End Function
 
     Public Function isActiveDirectoryShellPropertyPageInstalled(ByVal AdObjectType As Syncronizer.Windows.WindowsShellex.ADObjectTypes, ByVal code As String) As Boolean
-        Dim aduti As New Syncronizer.Windows.ActiveDirectoryUtilities
+        Dim util As New Syncronizer.Windows.ActiveDirectoryUtilities
         Dim de As System.DirectoryServices.DirectoryEntry = Nothing
-        aduti.ADDomainDN = aduti.GetCurrentDomainDN
+        util.ADDomainDN = util.GetCurrentDomainDN
         Try
             ' Reaches the DisplaySpecifiers container before the per-language entry, so lack of
             ' access is reported before any locale lookup.
-            de = aduti.GetDirectoryEntry("CN=DisplaySpecifiers," + aduti.GetConfigurationNamingContext())
+            de = util.GetDirectoryEntry("CN=DisplaySpecifiers," + util.GetConfigurationNamingContext())
         Catch ex As Exception
             MsgBox("Exception occurred loading installed components. " & ex.Message)
             Throw New System.ApplicationException("Unable to access Active Directory. " & ex.Message)
@@ -471,15 +471,15 @@ Public Class LanguageSupport
 
 
         Try
-            de = aduti.GetDirectoryEntry( _
-                "CN=" + sName + ",CN=" & code & ",CN=DisplaySpecifiers," + aduti.GetConfigurationNamingContext())
+            de = util.GetDirectoryEntry( _
+                "CN=" + sName + ",CN=" & code & ",CN=DisplaySpecifiers," + util.GetConfigurationNamingContext())
         Catch de_ex As Exception
             MsgBox("Exception occurred loading installed components. " & de_ex.Message)
             Throw New System.ApplicationException("Unable to access Active Directory. " & de_ex.Message)
         End Try
 
         Dim p As System.DirectoryServices.PropertyValueCollection
-        p = aduti.GetProperty(de, "adminPropertyPages", "")
+        p = util.GetProperty(de, "adminPropertyPages", "")
         Dim installed As Boolean = False
         ' Stops at the first entry carrying the guid.
         For Each s As String In p
@@ -489,7 +489,7 @@ Public Class LanguageSupport
             End If
         Next
 
-        aduti = Nothing
+        util = Nothing
         Return installed
     End Function
 

@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 Imports LanguageSupportTool
 Imports Syncronizer.Windows
 
-' The language support tool (005): Form1's jobs and its Select Language dialog, against the AD stand-in (stubs/ad)
+' The language support tool (005): Form1 and its Select Language dialog, against the AD stand-in (stubs/ad)
 ' that .ci/run starts. The handlers show message boxes; Answering closes them.
 Public Class LanguageToolTests
 
